@@ -1,0 +1,12 @@
+Public Enum enumWSState
+    ''' <summary>
+    ''' As the first member this has value 0, the default for an unset field.
+    ''' </summary>
+    unknown
+
+    firstinit
+
+    reinitlocal
+
+    reconnectlocal
+End Enum

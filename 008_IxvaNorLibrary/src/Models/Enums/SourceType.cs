@@ -1,0 +1,14 @@
+using static IxvaNor.Library.Helpers.Logic;
+
+namespace IxvaNor.Library.Models.Enums
+{
+    /// <summary>
+    /// Where a series' values come from.
+    /// </summary>
+    public enum SourceType
+    {
+        DataKonfig,
+        Formula,
+        Static
+    }
+}

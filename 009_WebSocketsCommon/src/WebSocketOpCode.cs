@@ -1,0 +1,12 @@
+namespace WebSockets.Common
+{
+	public enum WebSocketOpCode
+	{
+		ContinuationFrame = 0,
+		TextFrame = 1,
+		BinaryFrame = 2,
+		ConnectionClose = 8,
+		Ping = 9,
+		Pong = 10,
+	}
+}

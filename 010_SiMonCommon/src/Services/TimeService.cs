@@ -1,0 +1,13 @@
+using System;
+using SiMon_Common.Interfaces.Services;
+
+namespace SiMon_Common.Services
+{
+    public class TimeService : ITimeService
+    {
+        public DateTime GetCurrentTime() {
+            // Returns local time, not UTC.
+            return DateTime.Now;
+        }
+    }
+}

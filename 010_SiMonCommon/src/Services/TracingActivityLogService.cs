@@ -1,0 +1,32 @@
+using SiMon_Common.Interfaces.Services;
+using System.Collections.ObjectModel;
+using SiMon_Classes;
+using System;
+
+namespace SiMon_Common.Services {
+    public class TracingActivityLogService : IActivityLogService {
+        /// <summary>
+        /// The getter builds a new empty collection on every access, so added items are never kept
+        /// and reads always see an empty list.
+        /// </summary>
+        public ObservableCollection<clsDateString> ActivityLogItems => new ObservableCollection<clsDateString>();
+
+        public void AddToActivityLog(string activityMessage, MessagePriority priority = MessagePriority.info, bool refreshView = true) {
+            AddToActivityLog(new clsDateString(activityMessage, DateTime.Now, priority), refreshView);
+        }
+
+        /// <summary>
+        /// refreshView has no effect here.
+        /// </summary>
+        public void AddToActivityLog(clsDateString activityItem, bool refreshView = true) {
+            ActivityLogItems.Add(activityItem);
+        }
+
+        /// <summary>
+        /// The timestamp may be null and is passed through unchanged.
+        /// </summary>
+        public void AddToActivityLog(string activityMessage, MessagePriority priority, DateTime? timestamp, bool refreshView = true) {
+            AddToActivityLog(new clsDateString(activityMessage, timestamp, priority), refreshView);
+        }
+    }
+}
