@@ -5,7 +5,6 @@ using System.Net;
 using System.Threading;
 using WebSockets.Common;
 using WebSockets.Common.Events;
-using WebSockets.Common.Storage;
 using System.Net.Sockets;
 using System.Text;
 using WebSockets.Events;

@@ -7,7 +7,6 @@ using System.Text;
 using Newtonsoft.Json.Linq;
 using WebSockets.Common;
 using WebSockets.Common.Events;
-using WebSockets.Common.Policies;
 using WebSockets.Events;
 using WebSockets.Server.Http;
 

@@ -1,0 +1,8 @@
+using System;
+
+namespace WebSockets.Events
+{
+	public class ConnectionOpenedEventArgs : EventArgs
+	{
+	}
+}
