@@ -21,7 +21,7 @@ Public Class ShallowCompareHelper
     ''' <returns>Boolean</returns>
     Public Shared Function AreShallowEqual(Of T As IShallowEquatable(Of T))(item1 As T, item2 As T) As OneOf.OneOf(Of OneOf.Types.[True], UnequalPropertyValueInfo)
 
-        ' Only public properties marked with ShallowEqualPropertyAttribute are compared. Every
+        ' Only public properties marked with ShallowEqualPropertyAttribute (and not ignore) are compared. Every
         ' differing property is collected, not just the first one.
         Dim myType As Type = GetType(T)
         Dim myPropertyList As PropertyInfo() = myType.GetProperties()
@@ -31,7 +31,7 @@ Public Class ShallowCompareHelper
 
             Dim myShallowCompareAttribute = GetShallowAttribute([property])
 
-            If myShallowCompareAttribute Is Nothing Then
+            If myShallowCompareAttribute Is Nothing OrElse myShallowCompareAttribute.Ignore Then
 
                 ' Property will be not compared
                 Continue For

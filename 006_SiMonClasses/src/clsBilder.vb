@@ -152,7 +152,7 @@ Public Class clsBilder
     ''' Not serialized to XML, so a deserialized instance starts with False.
     ''' </summary>
     <XmlIgnore>
-    Public Property HasUnsavedChanges As Boolean
+    Public Property HasUnsavedChanges As Boolean Implements ISavable.HasUnsavedChanges
         Get
             Return _HasUnsavedChanges
         End Get

@@ -109,30 +109,30 @@ Partial Public MustInherit Class clsCacheBase
                     ' String, XAML and DateTime get no default, so an empty DateTime fails and
                     ' returns Nothing.
                     If Value = "" Then Value = 0
-                    DK.set_lastvaluebool(True, 1, CInt(Value))
+                    DK.lastvaluebool(True, 1) = CInt(Value)
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._Bool
                 Case clsDataKonfig.DataKonfigTyp._Integer
                     If Value = "" Then Value = 0
-                    DK.set_lastvalueint(True, 1, CLng(Value))
+                    DK.lastvalueint(True, 1) = CLng(Value)
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._Integer
                 ' An untyped value is stored as text and marked _String. Types not listed in
                 ' this Select leave both value and valuetyp unset.
                 Case clsDataKonfig.DataKonfigTyp._nix
                     If Value = "" Then Value = 0
-                    DK.set_lastvaluetext(True, 1, Value)
+                    DK.lastvaluetext(True, 1) = Value
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._String
                 Case clsDataKonfig.DataKonfigTyp._Numeric
                     If Value = "" Then Value = 0
-                    DK(True, 1) = CDec(Value)
+                    DK.lastvaluenumeric(True, 1) = CDec(Value)
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._Numeric
                 Case clsDataKonfig.DataKonfigTyp._String
-                    DK.set_lastvaluetext(True, 1, Value)
+                    DK.lastvaluetext(True, 1) = Value
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._String
                 Case clsDataKonfig.DataKonfigTyp._XAML
-                    DK.set_lastvaluetext(True, 1, Value)
+                    DK.lastvaluetext(True, 1) = Value
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._XAML
                 Case clsDataKonfig.DataKonfigTyp._DateTime
-                    DK.set_lastvaluedatetime(True, 1, CDate(Value))
+                    DK.lastvaluedatetime(True, 1) = CDate(Value)
                     DK.valuetyp = clsDataKonfig.DataKonfigTyp._DateTime
             End Select
             ' DKCacheAdd may swap DK for an existing cached instance, and that instance is

@@ -7,8 +7,6 @@ Imports CommunityToolkit.Mvvm.ComponentModel
 Partial Public MustInherit Class clsCacheBase
     Inherits ObservableObject
 
-    Default Public MustOverride ReadOnly Property DKBeforeLastValue(_sName As String) As Object
-
     ''' <summary>
     ''' Returns True when the file is absent or fully processed, and False after any exception,
     ''' which is logged.
@@ -387,7 +385,7 @@ Partial Public MustInherit Class clsCacheBase
 
                 ' Unlike the name-matched imports, this one checks nothing against the existing
                 ' entries. Everything read from the file is handed to AddRange as a whole.
-                TrySync(Sub() Me.CachedCMICGINET.AddRange(CachedCMICGINET), context)
+                TrySync(Sub() Me.ConfigCGIRead_Collect_Net.AddRange(CachedCMICGINET), context)
 
                 reader1.Close()
                 CachedCMICGINET = Nothing
@@ -425,7 +423,7 @@ Partial Public MustInherit Class clsCacheBase
 
                 ' Same as the CMICGINET import: the file's nets are passed on without any name
                 ' check against the cache.
-                TrySync(Sub() Me.CachedNeuralNets.AddRange(CachedNeuralNets), context)
+                TrySync(Sub() Me.CachedNeuralNetConfig.AddRange(CachedNeuralNets), context)
 
                 reader1.Close()
                 CachedNeuralNets = Nothing
@@ -598,7 +596,7 @@ Partial Public MustInherit Class clsCacheBase
 
                 ' No name matching here. The whole collection read from the file is passed to
                 ' AddRange.
-                TrySync(Sub() Me.CachedConfigAPIClasses.AddRange(CachedConfigAPIClasses), context)
+                TrySync(Sub() Me.ConfigApiClass_Collect.AddRange(CachedConfigAPIClasses), context)
 
                 reader1.Close()
                 CachedConfigAPIClasses = Nothing
@@ -636,7 +634,7 @@ Partial Public MustInherit Class clsCacheBase
 
                 ' No name matching here. The whole collection read from the file is passed to
                 ' AddRange.
-                TrySync(Sub() Me.CachedConfigAPIMethods.AddRange(CachedConfigAPIMethods), context)
+                TrySync(Sub() Me.ConfigApiMethod_Collect.AddRange(CachedConfigAPIMethods), context)
 
                 reader1.Close()
                 CachedConfigAPIMethods = Nothing

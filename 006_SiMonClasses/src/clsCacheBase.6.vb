@@ -8,12 +8,6 @@ Imports System.Threading
 Partial Public MustInherit Class clsCacheBase
   Inherits CommunityToolkit.Mvvm.ComponentModel.ObservableObject
 
-  ''' <summary>
-  ''' Default indexed property that derived classes must supply. Only its name-to-object shape is
-  ''' fixed here.
-  ''' </summary>
-  Default Public MustOverride ReadOnly Property DKBeforeLastValue(_sName As String) As Object
-
 #Region "Importmethodes"
   ''' <summary>
   ''' Every Import method follows the same contract. If the file is missing, it returns True and
@@ -43,9 +37,9 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsBACnetProperty)))
         Dim coll As ObservableCollection(Of clsBACnetProperty) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsBACnetProperty))
 
-        ' The whole BACnetPropertys list is replaced by the file contents through TrySync.
+        ' The whole ConfigBACnetProperty_Collect list is replaced by the file contents through TrySync.
         ' Entries added since the last save are lost.
-        TrySync(Sub() BACnetPropertys = coll, threadContext)
+        TrySync(Sub() ConfigBACnetProperty_Collect = coll, threadContext)
 
         ' Closing happens only on the success path, after the hand-over.
         myFileReader.Close()
@@ -80,7 +74,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim coll As ObservableCollection(Of clsBACnetServerProperty) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsBACnetServerProperty))
 
         ' The whole list is replaced, not merged, in the same way as the other imports.
-        TrySync(Sub() BACnetServerPropertys = coll, threadContext)
+        TrySync(Sub() ConfigBACnetServerProperty_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -114,7 +108,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim coll As ObservableCollection(Of clsBACnetTransport) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsBACnetTransport))
 
         ' The whole list is replaced, not merged, in the same way as the other imports.
-        TrySync(Sub() BACnetTransports = coll, threadContext)
+        TrySync(Sub() ConfigBACnetTransport_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -146,7 +140,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigBeckhoffNet)))
         Dim coll As ObservableCollection(Of clsConfigBeckhoffNet) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigBeckhoffNet))
 
-        TrySync(Sub() ConfigBeckhoffs = coll, threadContext)
+        TrySync(Sub() ConfigBeckhoff_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -178,7 +172,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigNModBusMaster)))
         Dim coll As ObservableCollection(Of clsConfigNModBusMaster) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigNModBusMaster))
 
-        TrySync(Sub() ConfigModBusMasters = coll, threadContext)
+        TrySync(Sub() ConfigNModBusMaster_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -210,7 +204,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigNModbusSlave)))
         Dim coll As ObservableCollection(Of clsConfigNModbusSlave) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigNModbusSlave))
-        TrySync(Sub() ConfigModBusSlaves = coll, threadContext)
+        TrySync(Sub() ConfigNModBusSlave_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -279,7 +273,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigSNMPManager)))
         Dim coll As ObservableCollection(Of clsConfigSNMPManager) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigSNMPManager))
-        TrySync(Sub() SNMPManagers = coll, threadContext)
+        TrySync(Sub() ConfigSNMPManager_Collect = coll, threadContext)
         myFileReader.Close()
         coll = Nothing
         mySerializer = Nothing
@@ -308,7 +302,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigOPCClient)))
         Dim coll As ObservableCollection(Of clsConfigOPCClient) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigOPCClient))
-        TrySync(Sub() ConfigOPCClients = coll, threadContext)
+        TrySync(Sub() ConfigOPCClient_Collect = coll, threadContext)
         myFileReader.Close()
         coll = Nothing
         mySerializer = Nothing
@@ -338,7 +332,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigKNXNet)))
         Dim coll As ObservableCollection(Of clsConfigKNXNet) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigKNXNet))
-        TrySync(Sub() KNXNets = coll, threadContext)
+        TrySync(Sub() ConfigKNXNet_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -371,7 +365,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigKNXData)))
         Dim coll As ObservableCollection(Of clsConfigKNXData) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigKNXData))
 
-        TrySync(Sub() ConfigWirkKNXrs = coll, threadContext)
+        TrySync(Sub() ConfigKNXDataR_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -400,11 +394,11 @@ Partial Public MustInherit Class clsCacheBase
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
 
-        ' Same element type as ConfigKNXr.txt, but it fills ConfigWirkKNXws.
+        ' Same element type as ConfigKNXr.txt, but it fills ConfigKNXDataW_Collect.
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigKNXData)))
         Dim coll As ObservableCollection(Of clsConfigKNXData) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigKNXData))
 
-        TrySync(Sub() ConfigWirkKNXws = coll, threadContext)
+        TrySync(Sub() ConfigKNXDataW_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -435,7 +429,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigCMICGIDATA)))
         Dim coll As ObservableCollection(Of clsConfigCMICGIDATA) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigCMICGIDATA))
 
-        TrySync(Sub() ConfigCMICGIDATAs = coll, threadContext)
+        TrySync(Sub() ConfigCGIRead_Collect_Data = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -469,7 +463,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigUDPCMI)))
         Dim coll As ObservableCollection(Of clsConfigUDPCMI) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigUDPCMI))
 
-        TrySync(Sub() ConfigUdpCMIRs = coll, threadContext)
+        TrySync(Sub() ConfigUDPCMIRead_Collect = coll, threadContext)
 
         myFileReader.Close()
         coll = Nothing
@@ -501,10 +495,10 @@ Partial Public MustInherit Class clsCacheBase
         ' If decryption gave back Nothing, this skips the import and the method still returns
         ' True, with the previous list unchanged.
         If Not myFileReader Is Nothing Then
-          ' Same element type as ConfigUDPCMIRead.txt, but it fills ConfigUdpCMIWs.
+          ' Same element type as ConfigUDPCMIRead.txt, but it fills ConfigUDPCMIWrite_Collect.
           Dim mySerializer = New Xml.Serialization.XmlSerializer(GetType(ObservableCollection(Of clsConfigUDPCMI)))
           Dim coll As ObservableCollection(Of clsConfigUDPCMI) = DirectCast(mySerializer.Deserialize(myFileReader), ObservableCollection(Of clsConfigUDPCMI))
-          TrySync(Sub() ConfigUdpCMIWs = coll, threadContext)
+          TrySync(Sub() ConfigUDPCMIWrite_Collect = coll, threadContext)
           myFileReader.Close()
           coll = Nothing
           mySerializer = Nothing

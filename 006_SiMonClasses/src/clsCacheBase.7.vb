@@ -19,153 +19,153 @@ Partial Public MustInherit Class clsCacheBase
         UpdateCollectionsIfKeyExists(collections, data, "datenpunkte", Nothing)
 
         'SchemaXAML
-        UpdateCollectionIfKeyExists(cache.CachedSchemaXAML, data, "schemaxaml", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedSchemaXAML, data, "schemaxaml", logger:=Nothing)
 
         'Bilder
-        UpdateCollectionIfKeyExists(cache.CachedImages, data, "bilder", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedImages, data, "bilder", logger:=Nothing)
 
         'regeln
-        UpdateCollectionIfKeyExists(cache.CachedRegeln, data, "regeln", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedRegeln, data, "regeln", logger:=Nothing)
 
         'meldungen
-        UpdateCollectionIfKeyExists(cache.CachedMeldungen, data, "meldungen", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedMeldungen, data, "meldungen", logger:=Nothing)
 
         'Formeln
-        UpdateCollectionIfKeyExists(cache.CachedFormeln, data, "formeln", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedFormeln, data, "formeln", logger:=Nothing)
 
         'Benutzer
-        UpdateCollectionIfKeyExists(cache.CachedUser, data, "benutzer", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedUser, data, "benutzer", logger:=Nothing)
 
         'Exports
-        UpdateCollectionIfKeyExists(cache.CachedExports, data, "exports", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedExports, data, "exports", logger:=Nothing)
 
         'Macros
-        UpdateCollectionIfKeyExists(cache.CachedMacros, data, "macros", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedMacros, data, "macros", logger:=Nothing)
 
         'Macro-Vorlagen
-        UpdateCollectionIfKeyExists(cache.CachedMacroVorlagen, data, "macrovorlagen", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedMacroVorlagen, data, "macrovorlagen", logger:=Nothing)
 
 
         'Mailclients
-        UpdateCollectionIfKeyExists(cache.CachedMailClients, data, "email", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedMailClients, data, "email", logger:=Nothing)
 
         'Filter
-        UpdateCollectionIfKeyExists(cache.CachedFilterIN, data, "eingangsfilter", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedFilterIN, data, "eingangsfilter", logger:=Nothing)
 
         'systems
-        UpdateCollectionIfKeyExists(cache.CachedXNSystem, data, "ini", Nothing)
-        UpdateCollectionIfKeyExists(cache.CachedXNSystemHistory, data, "systemhistory", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedXNSystem, data, "ini", logger:=Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedXNSystemHistory, data, "systemhistory", logger:=Nothing)
 
         'basicudp
-        UpdateCollectionIfKeyExists(cache.CachedBasicUDP, data, "basicudp", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedBasicUDP, data, "basicudp", logger:=Nothing)
 
         'host-connector
-        UpdateCollectionIfKeyExists(cache.CachedHostWebsocketConnectors, data, "websocketconnectors", Nothing)
+        UpdateCollectionIfKeyExists(cache.CachedHostWebsocketConnectors, data, "websocketconnectors", logger:=Nothing)
 
         'ConfigCGIRead_Collect_Data
         UpdateCollectionIfKeyExists(Of clsConfigCMICGIDATA)(
         cache.ConfigCGIRead_Collect_Data,
         data,
         "configcgidata",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigCGIRead_Collect_Net
         UpdateCollectionIfKeyExists(Of clsConfigCMICGINET)(
         cache.ConfigCGIRead_Collect_Net,
         data,
         "configcginet",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigUDPCMIRead_Collect
         UpdateCollectionIfKeyExists(Of clsConfigUDPCMI)(
         cache.ConfigUDPCMIRead_Collect,
         data,
         "configudpread",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigUDPCMIWrite_Collect
         UpdateCollectionIfKeyExists(Of clsConfigUDPCMI)(
         cache.ConfigUDPCMIWrite_Collect,
         data,
         "configudpwrite",
-        Nothing)
+        logger:=Nothing)
 
         'KNXNet_Collect
         UpdateCollectionIfKeyExists(Of clsConfigKNXNet)(
         cache.ConfigKNXNet_Collect,
         data,
         "configknxnet",
-        Nothing)
+        logger:=Nothing)
 
         'KNXDataR_Collect
         UpdateCollectionIfKeyExists(Of clsConfigKNXData)(
         cache.ConfigKNXDataR_Collect,
         data,
         "configknxr",
-        Nothing)
+        logger:=Nothing)
 
         'KNXDataW_Collect
         UpdateCollectionIfKeyExists(Of clsConfigKNXData)(
         cache.ConfigKNXDataW_Collect,
         data,
         "configknxw",
-        Nothing)
+        logger:=Nothing)
 
         'BACnetTransport_Collect
         UpdateCollectionIfKeyExists(Of clsBACnetTransport)(
         cache.ConfigBACnetTransport_Collect,
         data,
         "configbacnett",
-        Nothing)
+        logger:=Nothing)
 
         'BACnetProperty_Collect
         UpdateCollectionIfKeyExists(Of clsBACnetProperty)(
         cache.ConfigBACnetProperty_Collect,
         data,
         "configbacnetp",
-        Nothing)
+        logger:=Nothing)
 
         'BACnetServerProperty_Collect
         UpdateCollectionIfKeyExists(Of clsBACnetServerProperty)(
         cache.ConfigBACnetServerProperty_Collect,
         data,
         "configbacnetserverp",
-        Nothing)
+        logger:=Nothing)
 
         'BECKHOFF
         UpdateCollectionIfKeyExists(Of clsConfigBeckhoffNet)(
         cache.ConfigBeckhoff_Collect,
         data,
         "configbeckhoff",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigNModBusMaster_Collect
         UpdateCollectionIfKeyExists(Of clsConfigNModBusMaster)(
         cache.ConfigNModBusMaster_Collect,
         data,
         "configmodbusm",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigNModBusSlave_Collect
         UpdateCollectionIfKeyExists(Of clsConfigNModbusSlave)(
         cache.ConfigNModBusSlave_Collect,
         data,
         "configmodbuss",
-        Nothing)
+        logger:=Nothing)
 
         'KNNS
         UpdateCollectionIfKeyExists(Of clsConfigNeuralNet)(
         cache.CachedNeuralNetConfig,
         data,
         "neuralnets",
-        Nothing)
+        logger:=Nothing)
 
         'OPC
         UpdateCollectionIfKeyExists(Of clsConfigOPCClient)(
         cache.ConfigOPCClient_Collect,
         data,
         "opcclients",
-        Nothing)
+        logger:=Nothing)
 
         '********************************************************************************************
         'Die ConfigAPICollection kann nur klappen, wenn die Datenpunkte + Regeln + Schemas geladen wurden
@@ -175,28 +175,28 @@ Partial Public MustInherit Class clsCacheBase
         UpdateCollectionIfKeyExists(Of clsConfigApiClass)(cache.ConfigApiClass_Collect,
         data,
         "configapiclasses",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigApiMethod_Collect
         UpdateCollectionIfKeyExists(Of clsConfigApiMethod)(
         cache.ConfigApiMethod_Collect,
         data,
         "configapimethods",
-        Nothing)
+        logger:=Nothing)
 
         'ConfigSNMPManager_Collect
         UpdateCollectionIfKeyExists(Of clsConfigSNMPManager)(
         cache.ConfigSNMPManager_Collect,
         data,
         "configsnmp",
-        Nothing)
+        logger:=Nothing)
 
         'S7Collection Parents auslesen
         UpdateCollectionIfKeyExists(Of clsConfigS7Base)(
         cache.CachedS7Config,
         data,
         "s7config",
-        Nothing)
+        logger:=Nothing)
 
         ' Runs even when the data held no "s7config" key, so parents are set on whatever the S7
         ' list already holds. It must stay after the s7config update; moved earlier, newly loaded

@@ -128,6 +128,60 @@ Partial Public MustInherit Class clsCacheBase
     Public BackgroundLogLimit As Integer
     Protected ReadOnly _BackgroundLogsLock As Object
 
+    ''' <summary>
+    ''' Creates every collection and dictionary empty, and the locks.
+    ''' </summary>
+    Protected Sub New()
+        _LastCompiledMacroCodeLines = New List(Of String)
+        xNetValueStorageLock = New Object
+        xNetValueStorage = New Dictionary(Of String, Object)
+        NewDKCacheDictionary = New clsObservableConcurrentDictionary(Of String, clsDataKonfig)
+        NewDKCacheDictionaryX = New ConcurrentDictionary(Of String, clsDataKonfig)
+        ConvertedXamlsCacheDictionary = New ConcurrentDictionary(Of String, String)
+        CachedCallBacks = New ConcurrentDictionary(Of String, clsCallBackHandler)
+        CachedUser = New ObservableCollection(Of clsUser)
+        CachedSchemaXAML = New ObservableCollection(Of clsSchemaXAML)
+        CachedSchemaHTML = New ObservableCollection(Of clsWWWSchema)
+        CachedRegeln = New ObservableCollection(Of clsRegel)
+        CachedFormeln = New ObservableCollection(Of clsFormel)
+        CachedMeldungen = New ObservableCollection(Of clsMeldung)
+        CachedFilterIN = New ObservableCollection(Of clsFilterIN)
+        CachedMailClients = New ObservableCollection(Of clsMail)
+        CachedMacroVorlagen = New ObservableCollection(Of clsMacroVorlage)
+        CachedMacros = New ObservableCollection(Of clsMacro)
+        CachedExports = New ObservableCollection(Of clsExport)
+        SiMonUDPList = New ObservableCollection(Of clsSiMonInstanz)
+        CachedXNSystem = New ObservableCollection(Of clsXNSystem)
+        CachedXNSystemHistory = New ObservableCollection(Of clsXNSystemHistory)
+        CachedBasicUDP = New ObservableCollection(Of clsBasicUDP)
+        CachedImages = New ObservableCollection(Of clsBilder)
+        CachedPushIds = New ObservableCollection(Of String)
+        CachedNeuralNetConfig = New ObservableCollection(Of clsConfigNeuralNet)
+        CachedS7Config = New ObservableCollection(Of clsConfigS7Base)
+        CachedHostWebsocketConnectors = New ObservableCollection(Of clsHostWebsocketConnector)
+        ConfigUDPCMIRead_Collect = New ObservableCollection(Of clsConfigUDPCMI)
+        ConfigUDPCMIWrite_Collect = New ObservableCollection(Of clsConfigUDPCMI)
+        ConfigCGIRead_Collect_Net = New ObservableCollection(Of clsConfigCMICGINET)
+        ConfigCGIRead_Collect_Data = New ObservableCollection(Of clsConfigCMICGIDATA)
+        ConfigNModBusMaster_Collect = New ObservableCollection(Of clsConfigNModBusMaster)
+        ConfigNModBusSlave_Collect = New ObservableCollection(Of clsConfigNModbusSlave)
+        ConfigSNMPManager_Collect = New ObservableCollection(Of clsConfigSNMPManager)
+        ConfigOPCClient_Collect = New ObservableCollection(Of clsConfigOPCClient)
+        ConfigKNXNet_Collect = New ObservableCollection(Of clsConfigKNXNet)
+        ConfigKNXDataR_Collect = New ObservableCollection(Of clsConfigKNXData)
+        ConfigKNXDataW_Collect = New ObservableCollection(Of clsConfigKNXData)
+        ConfigBeckhoff_Collect = New ObservableCollection(Of clsConfigBeckhoffNet)
+        ConfigBACnetTransport_Collect = New ObservableCollection(Of clsBACnetTransport)
+        ConfigBACnetProperty_Collect = New ObservableCollection(Of clsBACnetProperty)
+        ConfigBACnetServerProperty_Collect = New ObservableCollection(Of clsBACnetServerProperty)
+        ConfigApiClass_Collect = New ObservableCollection(Of clsConfigApiClass)
+        ConfigApiMethod_Collect = New ObservableCollection(Of clsConfigApiMethod)
+        HostLogs = New ObservableCollection(Of clsHostLogMessage)
+        BackgroundLogs = New ObservableCollection(Of clsDateString)
+        _HostLogLock = New Object
+        _BackgroundLogsLock = New Object
+    End Sub
+
     Private m_LabelColor As String
     Private m_WetterInterval As String
     Private m_fehlerprot As Boolean

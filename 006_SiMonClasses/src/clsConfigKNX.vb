@@ -74,7 +74,7 @@ Public Class clsConfigKNXData
     End Sub
 
     Public Function ShallowEquals(other As clsConfigKNXData) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigKNXData).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigKNXData)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigKNXData)(Me, other)
     End Function
 
     Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType
@@ -101,7 +101,7 @@ Public Class clsConfigKNXNet
     <CSharp.ShallowEqualProperty>
     Public Property interval As Int32
     Public Property counter As Int32
-    Public Property sname As String Implements IDevOpsChangeable.SName
+    Public Property sname As String
     <CSharp.ShallowEqualProperty>
     Public Property ip As String
     <CSharp.ShallowEqualProperty>
@@ -122,7 +122,7 @@ Public Class clsConfigKNXNet
     End Sub
 
     Public Function ShallowEquals(other As clsConfigKNXNet) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigKNXNet).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigKNXNet)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigKNXNet)(Me, other)
     End Function
 
     Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType
@@ -144,7 +144,7 @@ Public Class clsConfigNModBusMaster
     Public Property Port As Integer
     <CSharp.ShallowEqualProperty>
     Public Property Aktiv As Integer
-    Public Property SName As String Implements IDevOpsChangeable.SName
+    Public Property SName As String
     <CSharp.ShallowEqualProperty>
     Public Property Bez As String
     <CSharp.ShallowEqualProperty>
@@ -172,7 +172,7 @@ Public Class clsConfigNModBusMaster
     End Sub
 
     Public Function ShallowEquals(other As clsConfigNModBusMaster) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigNModBusMaster).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigNModBusMaster)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigNModBusMaster)(Me, other)
     End Function
 
     Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType
@@ -189,7 +189,7 @@ Public Class clsConfigNModbusItem
 
     <CSharp.ShallowEqualProperty>
     Public Property DKNames As String
-    Public Property RefSName As String Implements IDevOpsChangeable.SName
+    Public Property RefSName As String
     <CSharp.ShallowEqualProperty>
     Public Property FuncType As ModbusFunctionType
     <CSharp.ShallowEqualProperty>
@@ -218,7 +218,7 @@ Public Class clsConfigNModbusItem
     End Sub
 
     Function ShallowEquals(other As clsConfigNModbusItem) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigNModbusItem).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigNModbusItem)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigNModbusItem)(Me, other)
     End Function
 
     Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType
@@ -235,6 +235,3 @@ Public Class clsConfigNModBusReadAddr
     Public Property Cyclesinterval As Integer
 End Class
 
-Public Class clsConfigNModBusWriteAddr
-    Inherits clsConfigNModbusItem
-End Class

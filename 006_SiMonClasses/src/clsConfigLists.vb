@@ -152,7 +152,7 @@ Public Class clsConfigTallenorCalc
         Tag = 2
         Monat = 3
     End Enum
-    Public Property id As Integer Implements IDevOpsChangeable.ID
+    Public Property id As Integer
     Property aktiv As Integer
         Get
             aktiv = _aktiv
@@ -215,7 +215,7 @@ Public Class clsConfigTallenorCalc
 
     Public Property wdhEnde As Date
 
-    Public Property refSName As String Implements IDevOpsChangeable.SName
+    Public Property refSName As String
 End Class
 
 Public Class clsConfigNeuralNet
@@ -246,11 +246,11 @@ Public Class clsConfigNeuralNet
     End Function
 
     Public Function ShallowEquals(other As clsConfigNeuralNet) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigNeuralNet).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigNeuralNet)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigNeuralNet)(Me, other)
     End Function
 
     Public Property ID As Integer
-    Public Property sname As String Implements IDevOpsChangeable.SName
+    Public Property sname As String
     Public Property bez As String
     Public Property InputDK As String
     Public Property InputNeurons As String
@@ -291,14 +291,14 @@ Public Class clsConfigCMICGIDATA
     Implements IDevOpsChangeable(Of clsConfigCMICGIDATA)
     Implements IInputOutput
 
-    Public Property ID As Integer Implements IDevOpsChangeable.ID
+    Public Property ID As Integer
 
     <ShallowEqualProperty>
     Public Property divTag As String
 
     Public Property RealDKRef As clsDataKonfig
     <ShallowEqualProperty>
-    Public Property refSName As String Implements IDevOpsChangeable.SName
+    Public Property refSName As String
     Public Function GetIdentifier() As String Implements IDevOpsChangeable.GetIdentifier
         Return ID.ToString()
     End Function
@@ -308,7 +308,7 @@ Public Class clsConfigCMICGIDATA
     End Sub
 
     Public Function ShallowEquals(other As clsConfigCMICGIDATA) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigCMICGIDATA).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigCMICGIDATA)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigCMICGIDATA)(Me, other)
     End Function
 
     Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType
@@ -331,7 +331,7 @@ Public Class clsConfigCMICGINET
     <XMLIgnore>
     Public ShallCancel As Boolean = False
 
-    Public Property ID As Integer Implements IDevOpsChangeable.ID
+    Public Property ID As Integer
 
     <ShallowEqualProperty>
     Public Property interval As Integer
@@ -379,7 +379,7 @@ Public Class clsConfigCMICGINET
     End Sub
 
     Public Function ShallowEquals(other As clsConfigCMICGINET) As OneOf.OneOf(Of OneOf.Types.True, UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigCMICGINET).ShallowEquals
-        Return CSharp.ShallowCompareHelper.AreShallowEqual(Of clsConfigCMICGINET)(Me, other)
+        Return ShallowCompareHelper.AreShallowEqual(Of clsConfigCMICGINET)(Me, other)
     End Function
 
     Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable.GetDevOpsSaveType

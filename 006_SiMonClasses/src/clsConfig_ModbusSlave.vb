@@ -35,7 +35,7 @@ Public Class clsConfigNModbusSlave
     <ShallowEqualProperty(ignore:=True)>
     Public Property Aktiv As Int32
 
-    Public Function GetIdentifier() As String Implements IDevOpsChangeable(Of clsConfigNModbusSlave).GetIdentifier, IInputOutput.GetIdentifier
+    Public Function GetIdentifier() As String Implements IDevOpsChangeable(Of clsConfigNModbusSlave).GetIdentifier
         Return SName
     End Function
 
@@ -43,7 +43,7 @@ Public Class clsConfigNModbusSlave
     ''' An empty or Nothing array leaves SName unchanged. Only the first value is used and any
     ''' further values are dropped.
     ''' </summary>
-    Public Sub SetIdentifier(ParamArray identifierValues() As String) Implements IDevOpsChangeable(Of clsConfigNModbusSlave).SetIdentifier, IInputOutput.SetIdentifier
+    Public Sub SetIdentifier(ParamArray identifierValues() As String) Implements IDevOpsChangeable(Of clsConfigNModbusSlave).SetIdentifier
         If identifierValues Is Nothing OrElse identifierValues.Length = 0 Then
             Exit Sub
         End If
@@ -51,14 +51,14 @@ Public Class clsConfigNModbusSlave
     End Sub
 
     ''' <summary>
-    ''' Bound only to IInputOutput.ShallowEquals; the ShallowEqualProperty markers above decide
+    ''' Bound to IDevOpsChangeable(Of T).ShallowEquals; the ShallowEqualProperty markers above decide
     ''' which properties take part.
     ''' </summary>
-    Public Function ShallowEquals(other As clsConfigNModbusSlave) As OneOf(Of [True], UnequalPropertyValueInfo) Implements IInputOutput.ShallowEquals
+    Public Function ShallowEquals(other As clsConfigNModbusSlave) As OneOf(Of [True], UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigNModbusSlave).ShallowEquals
         Return ShallowCompareHelper.AreShallowEqual(me,other)
     End Function
 
-    Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable(Of clsConfigNModbusSlave).GetDevOpsSaveType, IInputOutput.GetDevOpsSaveType
+    Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable(Of clsConfigNModbusSlave).GetDevOpsSaveType
         Return DevOpsSaveType.ModbusSlave
     End Function
 End Class

@@ -24,18 +24,18 @@ Public Class clsConfigOPCClient
     Public Property ReadAddrs As ObjectModel.ObservableCollection(Of clsConfigOPCClientItem) = New ObjectModel.ObservableCollection(Of clsConfigOPCClientItem)
     Public Property WriteAddrs As ObjectModel.ObservableCollection(Of clsConfigOPCClientItem) = New ObjectModel.ObservableCollection(Of clsConfigOPCClientItem)
 
-    Public Function GetIdentifier() As String Implements IDevOpsChangeable(Of clsConfigOPCClient).GetIdentifier, IInputOutput.GetIdentifier
+    Public Function GetIdentifier() As String Implements IDevOpsChangeable(Of clsConfigOPCClient).GetIdentifier
         Return SName
     End Function
 
-    Public Sub SetIdentifier(ParamArray identifierValues() As String) Implements IDevOpsChangeable(Of clsConfigOPCClient).SetIdentifier, IInputOutput.SetIdentifier
+    Public Sub SetIdentifier(ParamArray identifierValues() As String) Implements IDevOpsChangeable(Of clsConfigOPCClient).SetIdentifier
     End Sub
 
-    Public Function ShallowEquals(other As clsConfigOPCClient) As OneOf(Of [True], UnequalPropertyValueInfo) Implements IInputOutput.ShallowEquals
+    Public Function ShallowEquals(other As clsConfigOPCClient) As OneOf(Of [True], UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigOPCClient).ShallowEquals
         Return ShallowCompareHelper.AreShallowEqual(me, other)
     End Function
 
-    Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable(Of clsConfigOPCClient).GetDevOpsSaveType, IInputOutput.GetDevOpsSaveType
+    Public Function GetDevOpsSaveType() As DevOpsSaveType Implements IDevOpsChangeable(Of clsConfigOPCClient).GetDevOpsSaveType
         Return DevOpsSaveType.OPCClients
     End Function
 End Class

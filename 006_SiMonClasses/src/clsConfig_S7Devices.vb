@@ -200,9 +200,9 @@ Public Class clsConfigS7Base
     End Function
 
     ''' <summary>
-    ''' Not bound to an interface member, unlike GetIdentifier and GetDevOpsSaveType.
+    ''' Bound to IDevOpsChangeable(Of T).ShallowEquals like GetIdentifier and GetDevOpsSaveType.
     ''' </summary>
-    Public Function ShallowEquals(other As clsConfigS7Base) As OneOf(Of [True], UnequalPropertyValueInfo)
+    Public Function ShallowEquals(other As clsConfigS7Base) As OneOf(Of [True], UnequalPropertyValueInfo) Implements IDevOpsChangeable(Of clsConfigS7Base).ShallowEquals
         Return ShallowCompareHelper.AreShallowEqual(Me, other)
     End Function
 

@@ -462,7 +462,7 @@ Public Class clsDataKonfig
 
                     ' Same ByRef copy-back as for Bool. Invalid text leaves both the current
                     ' and the before value at 0.
-                    If Integer.TryParse(value, Me.lastvalueint) = False Then
+                    If Long.TryParse(value, Me.lastvalueint) = False Then
 
                         lastvalueint = 0
 
@@ -556,7 +556,7 @@ Public Class clsDataKonfig
 
                 Case DataKonfigTyp._Integer
 
-                    If Integer.TryParse(value, Me.lastvalueint) = False Then
+                    If Long.TryParse(value, Me.lastvalueint) = False Then
 
                         lastvalueint = 0
 
@@ -637,7 +637,7 @@ Public Class clsDataKonfig
                     End If
 
                 Case DataKonfigTyp._Integer
-                    If Integer.TryParse(value, Me.lastvalueint) = False Then
+                    If Long.TryParse(value, Me.lastvalueint) = False Then
                         lastvalueint = 0
                     End If
 

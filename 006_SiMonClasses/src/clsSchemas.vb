@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
-Imports SiMon.Languages
+Imports SiMon_Languages
 
 ''' <summary>
 ''' One value placed on a schema, with its position, margins, font size, colour, display flags,

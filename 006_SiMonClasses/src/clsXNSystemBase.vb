@@ -173,6 +173,13 @@ Public Class clsXNSystem
     Inherits clsXNSystemBase
     Implements IDevOpsChangeable(Of clsXNSystem)
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(id As Long)
+        Me.ID = id
+    End Sub
+
     Public Sub SetIdentifier(ParamArray identifierValues() As String) Implements IDevOpsChangeable(Of clsXNSystem).SetIdentifier
         If identifierValues Is Nothing OrElse identifierValues.Length = 0 Then Return
         Me.BEZ = identifierValues(0)

@@ -26,7 +26,7 @@ Public Module modDataKonfigExtensions
             Case clsDataKonfig.DataKonfigTyp._Integer
                 dk.lastvalueint(True, 1) = CLng(lastValue)
             Case clsDataKonfig.DataKonfigTyp._Numeric
-                dk(True, 1) = CDbl(lastValue)
+                dk.lastvaluenumeric(True, 1) = CDbl(lastValue)
             Case clsDataKonfig.DataKonfigTyp._String
                 dk.lastvaluetext(True, 1) = lastValue
             Case clsDataKonfig.DataKonfigTyp._XAML

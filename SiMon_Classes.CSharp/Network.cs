@@ -1,0 +1,34 @@
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Net;
+using System.Text.RegularExpressions;
+
+namespace SiMon_Classes.CSharp
+{
+    public record IPAddressInfo(IPAddress IP, IPAddress Mask, IPAddress Broadcast);
+
+    public static class Cli
+    {
+        /// <summary>
+        /// Runs ifconfig and returns each IPv4 address with its netmask and broadcast address (Nothing where ifconfig shows none).
+        /// </summary>
+        public static List<IPAddressInfo> ExecuteIfConfig()
+        {
+            ProcessStartInfo startInfo = new ProcessStartInfo("ifconfig") { RedirectStandardOutput = true, UseShellExecute = false };
+            string output;
+            using (Process process = Process.Start(startInfo))
+            {
+                output = process.StandardOutput.ReadToEnd();
+                process.WaitForExit();
+            }
+
+            List<IPAddressInfo> result = new List<IPAddressInfo>();
+            foreach (Match m in Regex.Matches(output, @"inet (?:addr:)?([\d.]+)\s+(?:netmask|Mask:)\s*([\d.]+)(?:\s+(?:broadcast|Bcast:)\s*([\d.]+))?"))
+            {
+                IPAddress broadcast = m.Groups[3].Success ? IPAddress.Parse(m.Groups[3].Value) : null;
+                result.Add(new IPAddressInfo(IPAddress.Parse(m.Groups[1].Value), IPAddress.Parse(m.Groups[2].Value), broadcast));
+            }
+            return result;
+        }
+    }
+}
