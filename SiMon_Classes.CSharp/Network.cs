@@ -10,11 +10,11 @@ namespace SiMon_Classes.CSharp
     public static class Cli
     {
         /// <summary>
-        /// Runs ifconfig and returns each IPv4 address with its netmask and broadcast address (Nothing where ifconfig shows none).
+        /// Runs /sbin/ifconfig (not on every user's PATH) and returns each IPv4 address with its netmask and broadcast address (Nothing where ifconfig shows none).
         /// </summary>
         public static List<IPAddressInfo> ExecuteIfConfig()
         {
-            ProcessStartInfo startInfo = new ProcessStartInfo("ifconfig") { RedirectStandardOutput = true, UseShellExecute = false };
+            ProcessStartInfo startInfo = new ProcessStartInfo("/sbin/ifconfig") { RedirectStandardOutput = true, UseShellExecute = false };
             string output;
             using (Process process = Process.Start(startInfo))
             {
@@ -23,10 +23,12 @@ namespace SiMon_Classes.CSharp
             }
 
             List<IPAddressInfo> result = new List<IPAddressInfo>();
-            foreach (Match m in Regex.Matches(output, @"inet (?:addr:)?([\d.]+)\s+(?:netmask|Mask:)\s*([\d.]+)(?:\s+(?:broadcast|Bcast:)\s*([\d.]+))?"))
+            foreach (Match m in Regex.Matches(output, @"inet (?:addr:)?([\d.]+)\s+(?:Bcast:([\d.]+)\s+)?(?:netmask|Mask:)\s*([\d.]+)(?:\s+broadcast\s+([\d.]+))?"))
             {
-                IPAddress broadcast = m.Groups[3].Success ? IPAddress.Parse(m.Groups[3].Value) : null;
-                result.Add(new IPAddressInfo(IPAddress.Parse(m.Groups[1].Value), IPAddress.Parse(m.Groups[2].Value), broadcast));
+                // Old-style output names Bcast before Mask, newer output names broadcast after netmask.
+                string bcast = m.Groups[2].Success ? m.Groups[2].Value : m.Groups[4].Value;
+                IPAddress broadcast = bcast.Length > 0 ? IPAddress.Parse(bcast) : null;
+                result.Add(new IPAddressInfo(IPAddress.Parse(m.Groups[1].Value), IPAddress.Parse(m.Groups[3].Value), broadcast));
             }
             return result;
         }

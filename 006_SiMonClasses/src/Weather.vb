@@ -111,13 +111,18 @@ Public Class Weather
     End Class
 
     ''' <summary>
+    ''' Base address of the forecast service; a setting so a run can point it at another server.
+    ''' </summary>
+    Public Shared ServiceAddress As String = "http://api.openweathermap.org"
+
+    ''' <summary>
     ''' Never throws. Any failure in the download or the parsing yields an empty list, so callers
     ''' cannot tell an error from a forecast with no entries.
     ''' </summary>
     Public Shared Function GetWeather(latitude As String, longitude As String) As List(Of WeatherDetails)
         ' mode=xml and units=metric decide the response format: XML, Celsius and metres per
         ' second. GetWeatherInfo and the "mps" suffix rely on both settings.
-        Dim url As String = String.Format("http://api.openweathermap.org/data/2.5/forecast?lat=" + latitude + "&lon=" + longitude + "&mode=xml&units=metric&APPID=YOUR_OPENWEATHERMAP_APP_ID")
+        Dim url As String = String.Format(ServiceAddress + "/data/2.5/forecast?lat=" + latitude + "&lon=" + longitude + "&mode=xml&units=metric&APPID=YOUR_OPENWEATHERMAP_APP_ID")
         Try
             Dim xmlDoc As XmlDocument = New XmlDocument()
             ' External resources that the response refers to, such as DTDs, are not resolved.

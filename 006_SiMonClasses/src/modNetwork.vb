@@ -17,6 +17,10 @@ Imports SiMon_Classes.CSharp
 ''' </summary>
 Public Module modNetwork
 
+    ' Settings so a run can point the broadcast and the local-IP probe at this machine.
+    Public BroadcastTarget As Net.IPAddress = Net.IPAddress.Broadcast
+    Public LocalIPProbeAddress As String = "8.8.8.8"
+
     ''' <summary>
     ''' Receivers only see this request if they listen on the same port; 18977 is used when no port
     ''' is given. The sender always identifies itself as a viewer instance.
@@ -38,9 +42,9 @@ Public Module modNetwork
 
         Try
 
-            ' Goes to 255.255.255.255. SendUDP sends once per local IPv4 address, so a host with
-            ' several adapters emits one datagram per adapter.
-            Call SendUDP(senderName, senderType, Net.IPAddress.Broadcast, port, data, encryption)
+            ' Goes to BroadcastTarget (255.255.255.255 by default). SendUDP sends once per local IPv4
+            ' address, so a host with several adapters emits one datagram per adapter.
+            Call SendUDP(senderName, senderType, BroadcastTarget, port, data, encryption)
 
         Catch ex As Exception
             Call LogError(ex, True)
@@ -333,7 +337,7 @@ Public Module modNetwork
 
             Using udpSocket As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.IP)
 
-                udpSocket.Connect("8.8.8.8", 65530)
+                udpSocket.Connect(LocalIPProbeAddress, 65530)
 
                 'https://stackoverflow.com/questions/6803073/get-local-ip-address
                 Dim endPoint As IPEndPoint = CType(udpSocket.LocalEndPoint, IPEndPoint)
