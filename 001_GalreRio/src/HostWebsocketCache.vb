@@ -51,7 +51,7 @@ Public Class HostWebsocketCache
     End Function
 
 
-    Public Function GetRedundancyClient() As WebSockets.Client.clsWSClient Implements IHostWebsocketCache.GetRedundancyClient
+    Public Function GetRedundancyClient() As clsWSClient Implements IHostWebsocketCache.GetRedundancyClient
         Return RedundancyInfo.Client
     End Function
 

@@ -1,4 +1,4 @@
-Imports System.Net
+Imports IPAddress = System.Net.IPAddress
 Imports SiMon_Classes
 
 ''' <summary>

@@ -1,6 +1,6 @@
 Imports SiMon_Classes
-Imports WebSockets.WSClient
-Imports WebSockets.WSCommon
+Imports WebSockets.Client
+Imports WebSockets.Common
 Imports System.Timers
 Imports WebSockets.Events
 Imports Newtonsoft.Json.Linq

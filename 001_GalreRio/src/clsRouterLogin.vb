@@ -48,7 +48,7 @@ Public Class clsRouterLogin
             .networkname = _Network
         }
 
-        Return New clsWSClient(InitObj)
+        Return New clsWSClientHostRouter(InitObj)
     End Function
 
 

@@ -1,11 +1,11 @@
 Imports System.Collections.ObjectModel
 Imports System.Timers
-Imports PrinoMex_Classes
+Imports SiMon_Classes
 Imports WebSockets.Common
 Imports System.Threading.Thread
 Imports System.ComponentModel
 Imports System.Runtime.CompilerServices
-Imports PrinoMex_Logging
+Imports SiMon_Logging
 Imports System.Threading
 Imports WebSockets.Common.Punchthrough
 Imports System.Collections.Concurrent

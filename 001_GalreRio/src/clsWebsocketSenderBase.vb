@@ -367,7 +367,7 @@ Public MustInherit Class clsWebsocketSenderBase
 
             ' The callback id is sent along so the answer can be matched to the handler registered
             ' in the cache under the same id.
-            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.GetImageData, imagedks, CallBackID, nameForValue:="value")
+            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.viewerrequestimagebinaries, imagedks, CallBackID, nameForValue:="value")
 
             timer.Start()
 
@@ -454,7 +454,7 @@ Public MustInherit Class clsWebsocketSenderBase
 
             AddHandler waitHandler.PropertyChanged, CallBackAnswereReceived
 
-            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.GetDKs, Nothing, CallBackID, nameForValue:="value")
+            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.viewerrequestdkscomp, Nothing, CallBackID, nameForValue:="value")
 
 
             timer.Start()
@@ -566,7 +566,7 @@ Public MustInherit Class clsWebsocketSenderBase
             AddHandler serverOnStartUPDK.ValueChanged, OnStartUpChanged
 
             Dim Message As JObject = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(_Socket.GetActiveClient.WebSocketServiceID,
-                                                                                                   clsCacheBase.WebsocketMessageType.ReloadHostRequest.GetEnumDescription,
+                                                                                                   clsCacheBase.WebsocketMessageType.configreloadhost.GetEnumDescription,
                                                                                                    "",
                                                                                                    "",
                                                                                                    "value",
@@ -666,10 +666,10 @@ Public MustInherit Class clsWebsocketSenderBase
         End If
 
         ' Posted values use "d" as the value name instead of the usual "value".
-        SendWebsocketRequest(clsCacheBase.WebsocketMessageType.PostDK, methodvaluepair, nameForValue:="d")
+        SendWebsocketRequest(clsCacheBase.WebsocketMessageType.viewerpostdk, methodvaluepair, nameForValue:="d")
 
 
-        Trace.TraceInformation($"Sending {clsCacheBase.WebsocketMessageType.PostDK}: {methodvaluepair}")
+        Trace.TraceInformation($"Sending {clsCacheBase.WebsocketMessageType.viewerpostdk}: {methodvaluepair}")
     End Sub
 
     Private Sub HandleDKViewerVariable(dk As clsDataKonfig, value As String, Optional timestamp As String = "")
@@ -821,7 +821,7 @@ Public MustInherit Class clsWebsocketSenderBase
                 _Logger.LogInfo(infoString)
             End If
 
-            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.GetDKData, MethodValuePair, waitHandler.CallBackID)
+            SendWebsocketRequest(clsCacheBase.WebsocketMessageType.viewerrequestdiagrammcomp, MethodValuePair, waitHandler.CallBackID)
 
             timer.Start()
             'Wait for the completion of the request
