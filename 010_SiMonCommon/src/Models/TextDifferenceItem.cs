@@ -1,4 +1,4 @@
-using static SiMon_Common.Models.DiffMatchPatch;
+using DiffMatchPatch;
 
 namespace SiMon_Common.Models;
 

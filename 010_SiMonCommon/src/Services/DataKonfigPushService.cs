@@ -27,7 +27,7 @@ public class DataKonfigPushService : IDataKonfigPushService
             var strValue = value.ToString();
 
             // Check if it is a numeric value
-            if (dataKonfig.valuetyp == clsDataKonfig.DataKonfigTyp.Value && double.TryParse(strValue, out var numericVal))
+            if (dataKonfig.valuetyp == clsDataKonfig.DataKonfigTyp._Numeric && double.TryParse(strValue, out var numericVal))
             {
                 _WebsocketSender.PostDKToWebsocket(dataKonfig, numericVal, "");
             }

@@ -32,4 +32,13 @@ public class DefaultCryptoService : ICryptoService
             return null;
         return _CryptImplementation.Decrypt(str);
     }
+
+    public string Encrypt(byte[] data)
+    {
+        // Same ASCII decoding and blank-input rule as Decrypt.
+        var str = _Encoding.GetString(data);
+        if (string.IsNullOrWhiteSpace(str))
+            return null;
+        return _CryptImplementation.Encrypt(str);
+    }
 }

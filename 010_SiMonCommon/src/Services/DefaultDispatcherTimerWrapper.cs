@@ -1,6 +1,7 @@
 using SiMon_Common.Interfaces.Services;
 using System;
 using System.Timers;
+using Timer = System.Timers.Timer;
 
 namespace SiMon_Common.Services;
 

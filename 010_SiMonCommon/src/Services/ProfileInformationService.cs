@@ -37,7 +37,7 @@ public class ProfileInformationService : IProfileInformationService
     }
 
     public bool IsAdminUser(clsUser user)
-        => user.rightConfigView == clsUser.UserTyp.Admin || user.rightConfigView == clsUser.UserTyp.Superuser;
+        => user.rightConfigView == clsUser.UserTyp._Admin || user.rightConfigView == clsUser.UserTyp._SysAdmin;
 
     public bool IsDevOpsUser(clsUser user)
         => user.rightCalcView == 1;

@@ -4,6 +4,7 @@ using SiMon_Common.Interfaces.Services;
 using SiMon_Classes;
 using GalreRio;
 using SiMon_Common.Models;
+using SiMon_Common.Enums;
 
 namespace SiMon_Common.Services
 {
@@ -26,14 +27,14 @@ namespace SiMon_Common.Services
 
         /// <summary>
         /// Resolves a startup profile string to a stored profile, then logs in. An empty, unmatched
-        /// or unknown string never reaches the host; the caller gets a NotLoggedIn/NoAnswer result
+        /// or unknown string never reaches the host; the caller gets a ProfileNotFound result
         /// with no profile.
         /// </summary>
         public async Task<ProfileLoginResults> LoginProfileByProfileName(string profileString, clsHostLoginOptions? options = null) {
             clsUserProfile? profile = await EvaluateProfileString(profileString);
             if (profile == null) {
                 await _DialogService.SendNotification("Profile not found", "Profile for startup parameter not found, please add profile and restart");
-                clsHostLoginResultArgs voidResult = new clsHostLoginResultArgs(UnsuccessfulHostRequestReason.NotLoggedIn, UnsuccessfulHostRequestReason.NoAnswer);
+                clsHostLoginResultArgs voidResult = new clsHostLoginResultArgs(UnsuccessfulHostRequestReason.ProfileNotFound, UnsuccessfulHostRequestReason.Unknown);
                 return new ProfileLoginResults(null, voidResult);
             }
 
@@ -41,13 +42,13 @@ namespace SiMon_Common.Services
         }
 
         /// <summary>
-        /// Obtains a password first and stops with WrongCredentials if none is available, so the
+        /// Obtains a password first and stops with InvalidPassword if none is available, so the
         /// host is only contacted with a password in hand.
         /// </summary>
         public async Task<ProfileLoginResults> LoginProfile(clsUserProfile profile, clsHostLoginOptions? options = null) {
             var (password, shouldRemember) = await AssureProfilePassword(profile);
             if (password == null) {
-                clsHostLoginResultArgs voidResult = new clsHostLoginResultArgs(UnsuccessfulHostRequestReason.WrongCredentials, UnsuccessfulHostRequestReason.NoAnswer);
+                clsHostLoginResultArgs voidResult = new clsHostLoginResultArgs(UnsuccessfulHostRequestReason.InvalidPassword, UnsuccessfulHostRequestReason.Unknown);
                 return new ProfileLoginResults(profile, voidResult);
             }
 
@@ -55,7 +56,7 @@ namespace SiMon_Common.Services
             // next attempt without restart.
             int hostLoginTimeout = await GetHostLoginTimeout();
             
-            IHostLogin hostLogin = _HostLoginService.GetLogin(profile.Port, createNewClientSocket: false, hostLoginTimeout);
+            IHostLogin hostLogin = _HostLoginService.GetLogin(profile.Port, sendNotifications: false, hostLoginTimeout);
             clsHostLoginResultArgs hostLoginResult= await hostLogin.TryLoginAsync(profile, password, options);
 
             bool loginSuccessful = hostLoginResult.WasSuccessful;

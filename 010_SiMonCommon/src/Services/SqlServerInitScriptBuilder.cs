@@ -7,8 +7,11 @@ using OneOf;
 using OneOf.Types;
 
 namespace SiMon_Common.Services {
-    [GenerateOneOf]
-    public partial class ScriptBuilderResult : OneOfBase<Success<string>, Error<ErrorData>> { }
+    public partial class ScriptBuilderResult : OneOfBase<Success<string>, Error<ErrorData>> {
+        public ScriptBuilderResult(OneOf<Success<string>, Error<ErrorData>> input) : base(input) { }
+        public static implicit operator ScriptBuilderResult(Success<string> value) => new(value);
+        public static implicit operator ScriptBuilderResult(Error<ErrorData> value) => new(value);
+    }
 
 
 

@@ -1,6 +1,5 @@
 using CommunityToolkit.Mvvm.Messaging;
 using SiMon_Classes;
-using SiMon_Classes.RequestMessages;
 using SiMon_Common.Enums;
 using SiMon_Common.Messages.Async;
 using SiMon_Common.Models;

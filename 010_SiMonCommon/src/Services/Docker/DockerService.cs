@@ -155,7 +155,7 @@ namespace SiMon_Common.Services.Docker
                     imagesCreateParameters,
                     authConfig: null,
                     progress: progress,
-                    token: token);
+                    cancellationToken: token);
                 return new OneOf.Types.Success();
             }
             catch (Exception ex)
