@@ -47,6 +47,7 @@ Public Enum DataKonfigTimeperiod
     Day = 6
     Month = 7
     Year = 8
+    Seconds30 = 9
 End Enum
 
 Public Enum enumDBType

@@ -122,7 +122,7 @@ namespace IxvaNor.Library.Services
         {
             _DataSources.Clear();
 
-            _NotificationService?.ShowSuccess("", AppSettings.Language == eLanguage.en ? "Cache cleared" : "Zwischengespeicherte Datenreihen gelöscht", TextNotificationArgs.Headerless);
+            _NotificationService?.ShowSuccess("", AppSettings.Language == AppLanguage.English ? "Cache cleared" : "Zwischengespeicherte Datenreihen gelöscht", TextNotificationArgs.Headerless);
         }
 
         public void CleanUpAllSources()
@@ -360,7 +360,7 @@ namespace IxvaNor.Library.Services
             // Every failed path ends here. The cancel warning is shown only when the token was
             // actually cancelled. Other failures return the same empty result without any notice.
             if (token.IsCancellationRequested)
-                _NotificationService?.ShowWarning("", AppSettings.Language == eLanguage.en ? "Requesting data was cancelled" : "Datenanfrage wurde abgebrochen", TextNotificationArgs.Headerless);
+                _NotificationService?.ShowWarning("", AppSettings.Language == AppLanguage.English ? "Requesting data was cancelled" : "Datenanfrage wurde abgebrochen", TextNotificationArgs.Headerless);
 
             return new FetchingResult(Array.Empty<double>(), Array.Empty<double>(), false);
         }
@@ -520,10 +520,10 @@ namespace IxvaNor.Library.Services
             {
                 // With no samples in the window, the last known value is drawn as a flat line. It
                 // starts at the later of lastvalueupdate and fromDate and ends at toDate.
-                var lastTimestamp = dk.lastvalueupdate;
+                var lastTimestamp = dk.get_lastvalueupdate(true);
                 if (lastTimestamp <= toDate)
                 {
-                    double lastValue = dk.lastvaluenumeric;
+                    double lastValue = dk.get_lastvaluenumeric(true);
 
                     OADates = lastTimestamp > fromDate ? [lastTimestamp.ToOADate(), toDate.ToOADate()] : [fromDate.ToOADate(), toDate.ToOADate()];
                     valueArray = [lastValue, lastValue];
@@ -582,39 +582,39 @@ namespace IxvaNor.Library.Services
             double returnValue;
             switch (dataKonfig.timePeriod)
             {
-                case DataKonfigTimeperiod.cEvery30Seconds:
+                case DataKonfigTimeperiod.Seconds30:
                     returnValue = timeSpan.TotalMinutes * 2;
                     break;
 
-                case DataKonfigTimeperiod.cEvery15Minutes:
+                case DataKonfigTimeperiod.Minutes15:
                     returnValue = timeSpan.TotalHours * 4;
                     break;
 
-                case DataKonfigTimeperiod.cEvery60Minutes:
+                case DataKonfigTimeperiod.Hour:
                     returnValue = timeSpan.TotalHours;
                     break;
 
-                case DataKonfigTimeperiod.cEveryDay:
+                case DataKonfigTimeperiod.Day:
                     returnValue = timeSpan.TotalDays;
                     break;
 
-                case DataKonfigTimeperiod.cEveryMonth:
+                case DataKonfigTimeperiod.Month:
                     returnValue = timeSpan.TotalDays / 30;
                     break;
 
-                case DataKonfigTimeperiod.cEveryYear:
+                case DataKonfigTimeperiod.Year:
                     returnValue = timeSpan.TotalDays / 365;
                     break;
 
-                case DataKonfigTimeperiod.cEveryMinute:
+                case DataKonfigTimeperiod.Minute:
                     returnValue = timeSpan.TotalMinutes;
                     break;
 
-                case DataKonfigTimeperiod.cEverySecond:
+                case DataKonfigTimeperiod.Second:
                     returnValue = timeSpan.TotalSeconds;
                     break;
 
-                case DataKonfigTimeperiod.cEvery5Minutes:
+                case DataKonfigTimeperiod.Minutes5:
                     returnValue = timeSpan.TotalMinutes / 5;
                     break;
 
@@ -642,9 +642,9 @@ namespace IxvaNor.Library.Services
             // hold a single type throughout.
             return valueDates[0].DataType switch
             {
-                clsDataKonfig.DataKonfigTyp.cNUMERISCH => valueDates.Select(x => x.WertNumeric).ToArray(),
-                clsDataKonfig.DataKonfigTyp.cINTEGER => valueDates.Select(x => (double)x.WertInt).ToArray(),
-                clsDataKonfig.DataKonfigTyp.cBOOL => valueDates.Select(x => (double)x.WertBool).ToArray(),
+                clsDataKonfig.DataKonfigTyp._Numeric => valueDates.Select(x => x.WertNumeric).ToArray(),
+                clsDataKonfig.DataKonfigTyp._Integer => valueDates.Select(x => (double)x.WertInt).ToArray(),
+                clsDataKonfig.DataKonfigTyp._Bool => valueDates.Select(x => (double)x.WertBool).ToArray(),
                 _ => valueDates.Select(x => x.WertNumeric).ToArray(),
             };
         }
@@ -671,9 +671,9 @@ namespace IxvaNor.Library.Services
 
             return valueDates[0].DataType switch
             {
-                clsDataKonfig.DataKonfigTyp.cNUMERISCH => valueDates.Average(x => x.WertNumeric),
-                clsDataKonfig.DataKonfigTyp.cINTEGER => valueDates.Average(x => x.WertInt),
-                clsDataKonfig.DataKonfigTyp.cBOOL => valueDates.Average(x => x.WertBool),
+                clsDataKonfig.DataKonfigTyp._Numeric => valueDates.Average(x => x.WertNumeric),
+                clsDataKonfig.DataKonfigTyp._Integer => valueDates.Average(x => x.WertInt),
+                clsDataKonfig.DataKonfigTyp._Bool => valueDates.Average(x => x.WertBool),
                 _ => 0,
             };
         }
@@ -691,9 +691,9 @@ namespace IxvaNor.Library.Services
 
             return valueDates[0].DataType switch
             {
-                clsDataKonfig.DataKonfigTyp.cNUMERISCH => valueDates.Min(x => x.WertNumeric),
-                clsDataKonfig.DataKonfigTyp.cINTEGER => valueDates.Min(x => x.WertInt),
-                clsDataKonfig.DataKonfigTyp.cBOOL => valueDates.Min(x => x.WertBool),
+                clsDataKonfig.DataKonfigTyp._Numeric => valueDates.Min(x => x.WertNumeric),
+                clsDataKonfig.DataKonfigTyp._Integer => valueDates.Min(x => x.WertInt),
+                clsDataKonfig.DataKonfigTyp._Bool => valueDates.Min(x => x.WertBool),
                 _ => 0,
             };
         }
@@ -711,9 +711,9 @@ namespace IxvaNor.Library.Services
 
             return valueDates[0].DataType switch
             {
-                clsDataKonfig.DataKonfigTyp.cNUMERISCH => valueDates.Max(x => x.WertNumeric),
-                clsDataKonfig.DataKonfigTyp.cINTEGER => valueDates.Max(x => x.WertInt),
-                clsDataKonfig.DataKonfigTyp.cBOOL => valueDates.Max(x => x.WertBool),
+                clsDataKonfig.DataKonfigTyp._Numeric => valueDates.Max(x => x.WertNumeric),
+                clsDataKonfig.DataKonfigTyp._Integer => valueDates.Max(x => x.WertInt),
+                clsDataKonfig.DataKonfigTyp._Bool => valueDates.Max(x => x.WertBool),
                 _ => 0,
             };
         }
@@ -770,14 +770,14 @@ namespace IxvaNor.Library.Services
             // matches, FirstOrDefault on the dictionary gives a default pair, so the result is
             // null.
             var sName = startSearchString + profileName + "_GlobalConfig";
-            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp.cPROFILE && x.Value.sName == sName).Value;
+            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
             return configKonfig;
         }
 
         public static clsDataKonfig? GetDashboardConfigDKFromCache(clsCacheBase cache, string dashboardIdentifier, string startSearchString = "xVV_")
         {
             var sName = startSearchString + "Dashboard_" + dashboardIdentifier;
-            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp.cPROFILE && x.Value.sName == sName).Value;
+            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
             return configKonfig;
         }
 

@@ -75,6 +75,11 @@ public static class DateHandler
 		}
 		return defaultReturn;
 	}
+	/// <summary>
+	/// An absolute wrapper gives its own date; a relative one is resolved against the current time.
+	/// </summary>
+	public static DateTime CalculateDate(DiagramDateWrapper dateWrapper) => dateWrapper.IsAbsolute ? dateWrapper.AbsoluteDateTime ?? DateTime.Now : CalculateDateRelative(dateWrapper);
+
 	private static DateTime CalculateDateRelative(DiagramDateWrapper dateWrapper)
 	{
 		DateTime now = DateTime.Now;

@@ -1,6 +1,8 @@
 using Newtonsoft.Json;
 using SiMon_Classes;
 using IxvaNor.Library.Models;
+using IxvaNor.Library.Models.Enums;
+using SiMon_Common.Extensions;
 using System.Collections.ObjectModel;
 using System.Globalization;
 
@@ -137,7 +139,7 @@ public static class FileHandler
 	public static async Task SaveToCsv(List<(string, double)> dateDoubles, string filePath, CancellationToken cancellationToken, string description = "")
 	{
 		// German culture writes a decimal comma, which is why fields are separated by semicolons.
-		CultureInfo culture = AppSettings.Language == SiMon_Common.Settings.Language.English
+		CultureInfo culture = AppSettings.Language == AppLanguage.English
 			? CultureInfo.GetCultureInfo("en-US")
 			: CultureInfo.GetCultureInfo("de-DE");
 		using StreamWriter writer = new(filePath);
@@ -154,7 +156,7 @@ public static class FileHandler
 	}
 	public static async Task SaveToCsv(List<(double, double)> doubleTuples, string filePath, CancellationToken cancellationToken, string description = "")
 	{
-		CultureInfo culture = AppSettings.Language == SiMon_Common.Settings.Language.English
+		CultureInfo culture = AppSettings.Language == AppLanguage.English
 			? CultureInfo.GetCultureInfo("en-US")
 			: CultureInfo.GetCultureInfo("de-DE");
 		using StreamWriter writer = new(filePath);

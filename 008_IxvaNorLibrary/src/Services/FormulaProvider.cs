@@ -1,5 +1,6 @@
 using CommunityToolkit.Mvvm.ComponentModel;
 using SiMon_Classes;
+using SiMon_Common.Extensions;
 using SiMon_Common.Interfaces.Services;
 using IxvaNor.Library.Models;
 using System.Collections.ObjectModel;

@@ -17,7 +17,7 @@ internal class WebsocketSender: clsWebsocketSenderBase
 	/// </summary>
 	protected override clsCacheBase.WebsocketMessageType GetInitRequest()
 	{
-		return clsCacheBase.WebsocketMessageType.RequestInitConfigCompressed;
+		return clsCacheBase.WebsocketMessageType.configrequestinitconfigcomp;
 	}
 
 

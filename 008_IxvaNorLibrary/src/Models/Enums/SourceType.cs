@@ -1,5 +1,3 @@
-using static IxvaNor.Library.Helpers.Logic;
-
 namespace IxvaNor.Library.Models.Enums
 {
     /// <summary>

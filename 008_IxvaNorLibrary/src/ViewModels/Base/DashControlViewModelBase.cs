@@ -352,7 +352,7 @@ namespace IxvaNor.Library.ViewModels.Base
             plt.Colors[0] = Colors.Transparent;
             plt.Colors[2] = palette.GetColor(colorIndex).WithOpacity(.2);
             plt.ShowLevels = false;
-            plt.GaugeMode = ScottPlot.RadialGaugeMode.Stack;
+            plt.GaugeMode = ScottPlot.RadialGaugeMode.Stacked;
             plt.BackgroundTransparencyFraction = 0;
             plt.MaximumAngle = 180;
             plt.CircularBackground = false;
@@ -368,7 +368,7 @@ namespace IxvaNor.Library.ViewModels.Base
                 // share a hue at different opacity.
                 plts.Colors[2] = palette.GetColor(colorIndex);
                 plts.Font.Color = ScottPlot.Color.FromHex("#131519");
-                plts.GaugeMode = ScottPlot.RadialGaugeMode.Stack;
+                plts.GaugeMode = ScottPlot.RadialGaugeMode.Stacked;
                 plts.BackgroundTransparencyFraction = 0;
                 plts.MaximumAngle = 180;
                 plts.CircularBackground = false;

@@ -220,7 +220,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
     {
         TimespanSelectionIsOpen = false;
         MeterInstance meterInstance = new(meter, year, month, day, aggregation, SelectedAggregationLevel, aggregationWeekdays);
-        MeterBarWrapper meterWrapper = new(meterInstance, new([], []));
+        MeterBarWrapper meterWrapper = new(meterInstance, new([], [], false), null!);
         SelectedMeters.Add(meterWrapper);
         if(regenerateAfter) await Regenerating(true);
     }
@@ -500,7 +500,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
     {
         // An empty result stands for no data. It is also returned on any exception, after an error
         // notification.
-        if (dk == null || _Messenger == null) return new([], []);
+        if (dk == null || _Messenger == null) return new([], [], false);
         CancellationTokenSource cancellationTokenSource = new();
         try
         {
@@ -515,7 +515,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
         catch (Exception ex)
         {
             ShowGenericError(ex.Message, ex.Message);
-            return new([], []);
+            return new([], [], false);
         }
         finally
         {

@@ -10,13 +10,12 @@ using Newtonsoft.Json;
 using ScottPlot;
 using ScottPlot.Plottables;
 using SiMon_Classes;
+using SiMon_Common.Extensions;
 using IxvaNor.Library.Events.Handler;
-using IxvaNor.Library.Extensions;
 using IxvaNor.Library.Interfaces;
 using IxvaNor.Library.Models;
 using IxvaNor.Library.Models.Enums;
 using IxvaNor.Library.Services;
-using IxvaNor.Library.ViewModels.Dialogs;
 
 namespace IxvaNor.Library.ViewModels.Base;
 
@@ -219,7 +218,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         // instead of after each removal.
         if (regenerateAfter)
         {
-            await RegeneratePlot(force: false, zoomToFit: false);
+            await RegeneratePlot(showNotification: false, reevaluateFromToValues: false);
         }
         else
         {
@@ -670,11 +669,11 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         }
 
         var instance = new FormulaInstance(
-            rawFormula: resultingString,
-            template: template,
-            showAsBars: false,
-            matchingType: ValueMatchingType.Minute,
-            variableValues: variableValues);
+            Name: resultingString,
+            Template: template,
+            MatchOnlyOnExistingValues: false,
+            ValueMatchingType: ValueMatchingType.Minute,
+            SourceNames: variableValues);
 
         AddFormula(instance);
 

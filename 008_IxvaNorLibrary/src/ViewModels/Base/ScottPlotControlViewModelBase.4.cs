@@ -1,6 +1,5 @@
 using System;
 using System.Drawing;
-using Bib = SiMon_Classes.Bibliothek;
 using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
 using CommunityToolkit.Mvvm.Messaging;
@@ -15,7 +14,6 @@ using IxvaNor.Library.Interfaces;
 using IxvaNor.Library.Models;
 using IxvaNor.Library.Models.Enums;
 using IxvaNor.Library.Services;
-using IxvaNor.Library.Services.MessageService;
 using IxvaNor.Library.ViewModels;
 using System.Linq;
 using System.Collections.Generic;
@@ -33,9 +31,9 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         // visibility and regression flag. New names get the next colour from the provider.
         if (!SignalVisuals.TryGetValue(name, out var param))
         {
-            param.color = ColorProvider.ConvertScottPlotToDrawing(ColorProvider.GetInstance().GetColor(this));
-            param.isVisible = true;
-            param.hasRegression = false;
+            param.Color = ColorProvider.ConvertScottPlotToDrawing(ColorProvider.GetInstance().GetColor(this));
+            param.Visibility = true;
+            param.Linear = false;
 
             SignalVisuals.Add(name, param);
         }
@@ -43,9 +41,9 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         var bar = PlotControl.Plot.Add.Bars(dates, values);
         bar.Horizontal = false;
 
-        var color = ColorProvider.ConvertDrawingToScottPlot(param.color);
+        var color = ColorProvider.ConvertDrawingToScottPlot(param.Color);
         bar.Color = color;
-        bar.IsVisible = param.isVisible;
+        bar.IsVisible = param.Visibility;
         bar.LegendText = name;
 
         // Add dummy bar for legend
@@ -95,7 +93,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             line.LineWidth = 0;
         }
 
-        var barContainer = new BarPlotContainer(bar, fakeLine, ColorProvider.ConvertDrawingToScottPlot(param.color), param.isVisible, param.hasRegression, unit, description);
+        var barContainer = new BarPlotContainer(bar, fakeLine, ColorProvider.ConvertDrawingToScottPlot(param.Color), param.Visibility, param.Linear, unit, description);
         if (string.IsNullOrWhiteSpace(barContainer.Bez)) barContainer.Bez = name;
 
         // Add event handlers
@@ -129,14 +127,14 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         // Just search once - if not found, create a new entry
         if (!SignalVisuals.TryGetValue(name, out var param))
         {
-            param.color = ColorProvider.ConvertScottPlotToDrawing(ColorProvider.GetInstance().GetColor(this));
-            param.isVisible = true;
-            param.hasRegression = false;
+            param.Color = ColorProvider.ConvertScottPlotToDrawing(ColorProvider.GetInstance().GetColor(this));
+            param.Visibility = true;
+            param.Linear = false;
 
             SignalVisuals.Add(name, param);
         }
 
-        var color = ColorProvider.ConvertDrawingToScottPlot(param.color);
+        var color = ColorProvider.ConvertDrawingToScottPlot(param.Color);
 
         // When another signal is chosen as the X axis, its values over the same time span become
         // the X values. The scatter then shows value against value instead of value against time.
@@ -157,13 +155,13 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         signal.LineWidth = 0;
         signal.MarkerSize = 3;
         signal.LegendText = name;
-        signal.IsVisible = param.isVisible;
+        signal.IsVisible = param.Visibility;
 
         // Hidden marker that belongs to the container; it starts at the origin.
         var marker = PlotControl.Plot.Add.Marker(0, 0, MarkerShape.FilledCircle, 10);
         marker.IsVisible = false;
 
-        var scatterContainer = new ScatterPlotContainer(signal, marker, ColorProvider.ConvertDrawingToScottPlot(param.color), param.isVisible, param.hasRegression, unit, description);
+        var scatterContainer = new ScatterPlotContainer(signal, marker, ColorProvider.ConvertDrawingToScottPlot(param.Color), param.Visibility, param.Linear, unit, description);
         if (string.IsNullOrWhiteSpace(scatterContainer.Bez)) scatterContainer.Bez = name;
 
         // Add event handlers
@@ -282,10 +280,10 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         PlotControl.UserInputProcessor.DoubleLeftClickBenchmark(false);
 
         // Enable panning with left mouse
-        PlotControl.UserInputProcessor.LeftClickDragPan(enable: true, allowWhileMouseOutsideCanvas: true, allowStartFromAxis: false);
+        PlotControl.UserInputProcessor.LeftClickDragPan(enable: true, horizontal: true, vertical: false);
 
         // Disable right mouse zooming
-        PlotControl.UserInputProcessor.RightClickDragZoom(enable: false, allowStartFromAxis: false, allowWhileMouseOutsideCanvas: false);
+        PlotControl.UserInputProcessor.RightClickDragZoom(enable: false, horizontal: false, vertical: false);
     }
 
     protected void SetFreeInteraction()

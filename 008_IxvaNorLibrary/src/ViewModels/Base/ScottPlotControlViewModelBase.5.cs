@@ -3,6 +3,7 @@ using ScottPlot;
 using ScottPlot.Plottables;
 using ScottPlot.Statistics;
 using SiMon_Classes;
+using SiMon_Common.Extensions;
 using SiMon_Common.Services.Notifications;
 using IxvaNor.Library.Events;
 using IxvaNor.Library.Interfaces;
@@ -15,10 +16,11 @@ namespace IxvaNor.Library.ViewModels.Base;
 
 public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAnalysationViewModel
 {
+    private Color? _HighlightingLineColor;
     public Color? HighlightingLineColor
     {
-        get => eh;
-        set => eh = value;
+        get => _HighlightingLineColor;
+        set => _HighlightingLineColor = value;
     }
 
     #region Events

@@ -9,36 +9,20 @@ using Newtonsoft.Json;
 using ScottPlot;
 using ScottPlot.Plottables;
 using GalreRio;
-using IxvaNor.Library.DataModels;
 using IxvaNor.Library.Events;
-using IxvaNor.Library.Events.MessengerMessages;
 using IxvaNor.Library.Interfaces;
-using IxvaNor.Library.LocalStorage;
 using IxvaNor.Library.Models;
-using IxvaNor.Library.ModifierWind;
-using IxvaNor.Library.ModifierWind.New_ModifierWind;
 using IxvaNor.Library.Models.Enums;
 using IxvaNor.Library.Services;
-using IxvaNor.Library.Services.ClipBoard;
-using IxvaNor.Library.Services.Update;
-using IxvaNor.Library.ViewModels.TabViewModels;
-using IxvaNor.Library.ViewModels.ValueViewerHubsViewModels;
-using IxvaNor.Library.ViewModels.Wrapper;
-using IxvaNor.Library.Windows;
 using System.Collections.ObjectModel;
 using System.Diagnostics;
 using System.Drawing;
-using IxvaNor.Library.ViewModels.ValueViewerHubsViewModels.Line;
 using SiMon_Classes;
-using SiMon_Classes.Interfaces;
 using System.IO;
-using SiMon_Classes.Classes;
 using SiMon_Common.Interfaces.Services;
-using IxvaNor.Library.ViewModels.TabViewModels.New_DiagramTab;
 using SiMon_Common.Services.Notifications;
 using Enum = System.Enum;
 using Color = System.Drawing.Color;
-using static IxvaNor.Library.Services.ClipBoard.ClipboardHelper;
 using System.Diagnostics.CodeAnalysis;
 
 #nullable enable
@@ -141,7 +125,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
     private INotificationManagerService? _NotificationService;
 
     [ObservableProperty]
-    private Dictionary<string, (Color color, bool isVisible, bool hasLR)> _SignalVisuals = new();
+    private Dictionary<string, (Color Color, bool Visibility, bool Linear)> _SignalVisuals = new();
 
     /// <summary>
     /// Empty placeholder statistics, so bindings have a non-null value before any data has been
