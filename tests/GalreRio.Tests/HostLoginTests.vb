@@ -19,7 +19,7 @@ Public Class HostLoginTests
                           "type:'Numeric',unit:'°C',values:[{time:'2024-05-01T10:00:00',value:20.5},{time:'2024-05-01T11:00:00',value:21},{time:'2024-05-02T10:00:00',value:19}]}]}")
         _Host = New SiMonHost.HostStandIn(dataFile)
         Assert.True(_Host.ConnectAsync("127.0.0.1", port, _Network).Result)
-        _Login = New clsHostLogin("127.0.0.1", port, 0, timeoutInterval:=5000)
+        _Login = New clsHostLogin("127.0.0.1", port, 0)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
