@@ -10,15 +10,16 @@ public class DefaultVersionNumberService : IVersionNumberService
     /// First placeholder selects the product (Viewer or DevOps), second carries the network name as
     /// a query value.
     /// </summary>
-    private const string _VersionUriFormat = "https://www.updates.example/VersionSimon{0}.php?n={1}";
+    private readonly string _VersionUriFormat;
 
     private const string _ViewerVersionID = "Viewer";
     private const string _DevOpsVersionID = "DevOps";
 
     private readonly SiMon_Classes.ILogger _Logger;
 
-    public DefaultVersionNumberService(SiMon_Classes.ILogger logger)
+    public DefaultVersionNumberService(SiMon_Classes.ILogger logger, string updateAddress = "https://www.updates.example")
     {
+        _VersionUriFormat = updateAddress + "/VersionSimon{0}.php?n={1}";
         _Logger = logger ?? throw new ArgumentNullException(nameof(logger));
     }
 

@@ -4,11 +4,11 @@ using CommunityToolkit.Mvvm.ComponentModel;
 using CommunityToolkit.Mvvm.Input;
 using CommunityToolkit.Mvvm.Messaging;
 using MahApps.Metro.Controls.Dialogs;
-using PrinoMex_Classes;
-using PrinoMex_Common.Interfaces.Services;
-using PrinoMex_Common.Messages;
-using PrinoMex_Common.Services.Notifications;
-using PrinoMex_Common.ViewModels;
+using SiMon_Classes;
+using SiMon_Common.Interfaces.Services;
+using SiMon_Common.Messages;
+using SiMon_Common.Services.Notifications;
+using SiMon_Common.ViewModels;
 using IxvaNor.Library;
 using IxvaNor.Library.Interfaces;
 using IxvaNor.Library.Models;
@@ -21,7 +21,7 @@ using System.Diagnostics.CodeAnalysis;
 using GalreRio;
 using ScottPlot.WPF;
 using IxvaNor.Library.Models.Messages;
-using PrinoMex_Languages;
+using SiMon_Languages;
 
 namespace IxvaNor.Library.ViewModels;
 
@@ -40,10 +40,10 @@ public partial class MainViewModel : ViewModelBase
     /// Gets the service responsible for displaying and managing dialog interactions within the application.
     /// </summary>
     /// <remarks>Use this property to access dialog functionality provided by an implementation of
-    /// IPrinomexDialogService. The service abstracts dialog operations, allowing for consistent user interaction across
+    /// ISimonDialogService. The service abstracts dialog operations, allowing for consistent user interaction across
     /// the application. This property is useful when you need to show alerts, confirmations, or custom dialogs from
     /// within ViewModels or other UI logic.</remarks>
-    public IPrinomexDialogService DialogService { get; }
+    public ISimonDialogService DialogService { get; }
 
     /// <summary>
     /// Gets the <see cref="IMessenger"/> instance used for sending and receiving messages between components.
@@ -149,7 +149,7 @@ public partial class MainViewModel : ViewModelBase
     /// <summary>
     /// Class constructor
     /// </summary>
-    public MainViewModel(IPrinomexDialogService dialogService, Cache cache, IMessenger messenger, ILogger logger
+    public MainViewModel(ISimonDialogService dialogService, Cache cache, IMessenger messenger, ILogger logger
         , ILocalStorageService localStorageService, ILanguageProvider languageProvider, INotificationManagerService notificationService
         , IProfileStringService profileStringService, ICredentialService credentialService, IHostLoginService hostLoginService
         , IDashboardElementFactory dashboardElementFactory)
@@ -175,6 +175,9 @@ public partial class MainViewModel : ViewModelBase
         Messenger.Register<BusyMessage>(this, BusyMessageHandler);
         Messenger.Register<BusyProgressMessage>(this, BusyProgressMessageHandler);
         Messenger.Register<OpenUserManualMessage>(this, OpenUserManualMessageHandler);
+        // The login view reports each attempt; the logout asks to close the content.
+        Messenger.Register<UserLoginAttemptMessage>(this, (recipient, message) => LoginCommand.Execute(message));
+        Messenger.Register<CloseControlRequestMessage>(this, CloseControlRequestMessageHandler);
     }
 
     #endregion Constructor
@@ -245,11 +248,11 @@ public partial class MainViewModel : ViewModelBase
     {
         if (CurrentContent == null) return;
 
-        // The prompt follows the app language; every language other than EnUS gets the German
+        // The prompt follows the app language; every language other than English gets the German
         // text. The current title is offered as the default input.
         var result = AppSettings.Language switch
         {
-            AppLanguage.EnUS => await DialogService.SendUserInputRequest("Enter new name for Config", "", container.Title),
+            AppLanguage.English => await DialogService.SendUserInputRequest("Enter new name for Config", "", container.Title),
             _ => await DialogService.SendUserInputRequest("Konfigurations-Namen eingeben", "", container.Title),
         };
 
@@ -386,6 +389,18 @@ public partial class MainViewModel : ViewModelBase
         UserManualIsOpen = true;
     }
 
+    /// <summary>
+    /// The logout ("01") closes this login's connection and returns to the login view.
+    /// </summary>
+    private void CloseControlRequestMessageHandler(object recipient, CloseControlRequestMessage message)
+    {
+        if (message.Identifier != "01")
+            return;
+
+        _Cache.Websocket?.ManuallyClose();
+        CurrentContent = null;
+    }
+
     #endregion MessageHandlers
 
     #region Non-Commands
@@ -422,7 +437,7 @@ public partial class MainViewModel : ViewModelBase
             // Any exception, including cancellation through the token, is logged and swallowed
             // below, so the caller continues as if loading ended; the caches are then left as they
             // were.
-            bool connectRequestSuccessful = await websocketSender.SendInitRequestAndWaitForAnswerAsync("ValueViewer", token);
+            bool connectRequestSuccessful = await websocketSender.SendInitRequestAndWaitForAnswerAsync(token);
 
             if (!connectRequestSuccessful)
             {

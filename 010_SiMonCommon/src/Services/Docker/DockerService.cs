@@ -23,11 +23,11 @@ namespace SiMon_Common.Services.Docker
     {
         private readonly DockerClient _Client;
 
-        public DockerService()
+        public DockerService(Uri? endpoint = null)
         {
-            // Uses the default engine endpoint for the platform; the client lives as long as this
-            // service.
-            this._Client = new DockerClientConfiguration().CreateClient();
+            // Uses the given engine endpoint, or the default one for the platform when none is given;
+            // the client lives as long as this service.
+            this._Client = new DockerClientConfiguration(endpoint).CreateClient();
         }
 
         public void InitialiseLocalService()

@@ -397,7 +397,7 @@ namespace IxvaNor.Controls.WPF.Controls
 
             // Bool data points become a toggle switch. Every other value type becomes a single
             // value display.
-            if (_DkToAdd.valuetyp == clsDataKonfig.DataKonfigTyp.Bool)
+            if (_DkToAdd.valuetyp == clsDataKonfig.DataKonfigTyp._Bool)
             {
                 element = new ToggleSwitchControl(vm.NotificationService, vm.Messenger);
             }

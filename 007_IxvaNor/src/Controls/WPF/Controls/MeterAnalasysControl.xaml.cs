@@ -198,7 +198,7 @@ namespace IxvaNor.Controls.WPF.Controls
 
       // The selection wizard needs a known interval type. Otherwise an error is shown and nothing
       // opens.
-      if (vm.SelectedAggregationLevel == AggregationLevel.Unknown)
+      if (vm.SelectedAggregationLevel == AggregationLevel.None)
       {
         vm.ShowGenericError("No valid meter interval type was set", "Zähler-Interval wurde nicht korrekt gesetzt");
         return;
@@ -227,7 +227,7 @@ namespace IxvaNor.Controls.WPF.Controls
       if (_SelectionWrapPanel == null) return;
       _SelectionWrapPanel.Children.Clear();
 
-      var content = AppSettings.Language == AppLanguage.DE_DE ? "Summe" : "Sum";
+      var content = AppSettings.Language == AppLanguage.Deutsch ? "Summe" : "Sum";
       var button = CreateTextButton(content, true, async () =>
       {
         _SelectedAggregation = Aggregation.Sum;
@@ -238,9 +238,9 @@ namespace IxvaNor.Controls.WPF.Controls
       // Ergänzung Median-Agregation
       content = "Median ⌀";
       // Median is offered only outside the all-time view and not for the 15-minute level.
-      button = CreateTextButton(content, !vm.AllTimeIsSelected && vm.SelectedAggregationLevel != AggregationLevel.Days_15Minutes, async () =>
+      button = CreateTextButton(content, !vm.AllTimeIsSelected && vm.SelectedAggregationLevel != AggregationLevel.None, async () =>
       {
-        _SelectedAggregation = Aggregation.Average;
+        _SelectedAggregation = Aggregation.Median;
         // Median asks for one level less than sum. For example, in the days view (3) a median
         // stops after the month and then offers the weekday split instead of a single day.
         await LoadYears(vm, selectedTimespan - 1);
@@ -335,7 +335,7 @@ namespace IxvaNor.Controls.WPF.Controls
       if (_SelectionWrapPanel == null || _SelectedYear == null || _SelectedMonth == null) return;
 
       // Für Aggregation.Sum kein Weekday Selection-Bedarf
-      if(_SelectedAggregation != Aggregation.Average)
+      if(_SelectedAggregation != Aggregation.Median)
       {
         await ConfirmSelection(vm);
         return;
@@ -343,7 +343,7 @@ namespace IxvaNor.Controls.WPF.Controls
 
       _SelectionWrapPanel.Children.Clear();
 
-      var content = AppSettings.Language == AppLanguage.DE_DE ? "Alle Tage der Woche" : "All days of the week";
+      var content = AppSettings.Language == AppLanguage.Deutsch ? "Alle Tage der Woche" : "All days of the week";
       var btnD = CreateTextButton(content, true, async () =>
       {
         _SelectedAggregationWeekdays = AggregationWeekdays.AllDays;
@@ -351,12 +351,12 @@ namespace IxvaNor.Controls.WPF.Controls
       });
       _SelectionWrapPanel.Children.Add(btnD);
 
-      content = AppSettings.Language == AppLanguage.DE_DE ? "Wochentage|Sa.|So." : "Weekdays|Sa.|Su.";
+      content = AppSettings.Language == AppLanguage.Deutsch ? "Wochentage|Sa.|So." : "Weekdays|Sa.|Su.";
       // Adds three separate analyses per meter: weekdays, Saturdays and Sundays. The first two
       // skip regeneration so it runs once, after the last one.
       btnD = CreateTextButton(content, true, async () =>
       {
-        _SelectedAggregationWeekdays = AggregationWeekdays.Weekdays;
+        _SelectedAggregationWeekdays = AggregationWeekdays.Weekday;
         await ConfirmSelection(vm, false);
         _SelectedAggregationWeekdays = AggregationWeekdays.Saturday;
         await ConfirmSelection(vm, false);

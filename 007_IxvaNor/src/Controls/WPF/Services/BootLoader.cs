@@ -2,6 +2,9 @@ using CommunityToolkit.Mvvm.Messaging;
 using Microsoft.Extensions.DependencyInjection;
 using SiMon_Classes;
 using SiMon_CommonControls.WPF.Services;
+using SiMon_CommonControls.WPF.ViewModels;
+using SiMon_Common.Interfaces.Facade;
+using CryptoLib;
 using SiMon_Common.Interfaces.Services;
 using SiMon_Common.Services;
 using SiMon_Common.Services.Notifications;
@@ -46,6 +49,7 @@ public class BootLoader
         _Services.AddSingleton<ScottPlotControlViewModel>();
         _Services.AddSingleton<DashControlViewModel>();
         _Services.AddSingleton<NotificationDetailViewModel>();
+        _Services.AddSingleton<LoginViewModel>();
     }
 
     private void AddServices()
@@ -56,8 +60,12 @@ public class BootLoader
         ICredentialService _CredentialService = new DefaultCredentialService(_WindowsCredentialHandler);
         ILocalStorageService _LocalStorageService = new DefaultLocalStorageService(_CredentialService);
 
-        // Host and both ports are passed as given; the two ports are the same here.
-        IHostLoginService hostLoginService = new DefaultHostLoginService("router.monitoring.example", 80, 80);
+        // Host and both ports are passed as given; the two ports are the same here. The router is a
+        // setting (environment variable VALUEVIEWER_ROUTER, "host[:port]") so a run can point the
+        // viewer at another router; without it the code's router is used.
+        string[] router = (Environment.GetEnvironmentVariable("VALUEVIEWER_ROUTER") ?? "router.monitoring.example:80").Split(':');
+        int routerPort = router.Length > 1 ? int.Parse(router[1]) : 80;
+        IHostLoginService hostLoginService = new DefaultHostLoginService(router[0], routerPort, routerPort);
 
         _Services.AddSingleton(_CredentialService);
         _Services.AddSingleton(_LocalStorageService);
@@ -80,13 +88,26 @@ public class BootLoader
         _Services.AddSingleton<ILocalStorageService, DefaultLocalStorageService>();
         _Services.AddSingleton<ICredentialService, DefaultCredentialService>();
         _Services.AddSingleton<ICredentialHandler, WindowsCredentialHandler>();
-        _Services.AddSingleton<ILogger>(new clsSimpleLogger("ValueViewer", true, true, clsMainLogger.LoggerPlatform.WPF, SimonLogLevel.Debug));
+        _Services.AddSingleton<ILogger>(new clsSimpleLogger("ValueViewer", true, true, clsMainLogger.LoggerPlatform.WPF));
         _Services.AddSingleton<ILanguageProvider, LanguageProvider>();
         _Services.AddSingleton<IDispatcherService, WindowsDispatcherService>();
         _Services.AddSingleton<IProfileStringService, ProfileStringService>();
         _Services.AddSingleton<IDashboardElementFactory, DashboardElementFactory>();
 
         _Services.AddNotificationManager<NotificationDetailViewModel>();
+        _Services.AddSingleton<IActivityLogService, TracingActivityLogService>();
+        _Services.AddSingleton<ICommunicationService, CommunicationService>();
+
+        // The login view's services.
+        _Services.AddSingleton<ILocalisationService, LocalisationService>();
+        _Services.AddSingleton<ITimeService, TimeService>();
+        _Services.AddSingleton<ICryptoService>(new DefaultCryptoService(new CryptWithSalt(clsCacheBase.AES_Pass, clsCacheBase.AES_Salt)));
+        _Services.AddSingleton<ILoginControlServices, LoginControlServices>();
+
+        // The diagram and dashboard view models take the sender of the current login (null before
+        // one) and a new diagram's data, as ScottPlotViewModel hands them in.
+        _Services.AddTransient(provider => provider.GetRequiredService<IxvaNor.Library.Models.Cache>().WebsocketSender!);
+        _Services.AddTransient<DiagramData>();
     }
 
     public static async Task LoadLocalSettings(ILocalStorageService localStorageService)
@@ -142,20 +163,20 @@ public class DashboardElementFactory : IDashboardElementFactory
     public DashboardElement GetDashboardElementsEnumFromType(IDashboardElement baseDashboardElement)
     {
         // Type checks run in order and the first match wins; a subclass placed after its base type
-        // would be reported as the base. Unknown types map to Invalid.
+        // would be reported as the base. Unknown types map to Undefined.
         if (baseDashboardElement is AnnotationControl) return DashboardElement.Annotation;
-        else if (baseDashboardElement is PieChartControl) return DashboardElement.PieGauge;
+        else if (baseDashboardElement is PieChartControl) return DashboardElement.PieChart;
         else if (baseDashboardElement is PortionsGaugeControl) return DashboardElement.PortionsGauge;
-        else if (baseDashboardElement is SimpleDiagramControl) return DashboardElement.Graph;
-        else if (baseDashboardElement is SingleValueDisplayControl) return DashboardElement.SimpleValue;
+        else if (baseDashboardElement is SimpleDiagramControl) return DashboardElement.SimpleDiagram;
+        else if (baseDashboardElement is SingleValueDisplayControl) return DashboardElement.SingleValueDisplay;
         else if (baseDashboardElement is ToggleSwitchControl) return DashboardElement.ToggleSwitch;
         else if (baseDashboardElement is ValueChangesListControl) return DashboardElement.ValueChangesList;
-        else if (baseDashboardElement is ValueGaugeControl) return DashboardElement.CircularGauge;
-        else return DashboardElement.Invalid;
+        else if (baseDashboardElement is ValueGaugeControl) return DashboardElement.ValueGauge;
+        else return DashboardElement.Undefined;
     }
 
     /// <summary>
-    /// Returns null for Invalid or any unhandled type, so callers must skip null results. Only the
+    /// Returns null for Undefined or any unhandled type, so callers must skip null results. Only the
     /// annotation control receives readOnly, and only the graph and value-changes list receive the
     /// websocket sender.
     /// </summary>
@@ -169,14 +190,14 @@ public class DashboardElementFactory : IDashboardElementFactory
         return dashboardElementData.Type switch
         {
             DashboardElement.Annotation => new AnnotationControl(notificationService, messenger, dashboardElementData, readOnly),
-            DashboardElement.PieGauge => new PieChartControl(notificationService, messenger, dashboardElementData),
+            DashboardElement.PieChart => new PieChartControl(notificationService, messenger, dashboardElementData),
             DashboardElement.PortionsGauge => new PortionsGaugeControl(notificationService, messenger, dashboardElementData),
-            DashboardElement.Graph => new SimpleDiagramControl(notificationService, websocketSender, messenger, dashboardElementData),
-            DashboardElement.SimpleValue => new SingleValueDisplayControl(notificationService, messenger, dashboardElementData),
+            DashboardElement.SimpleDiagram => new SimpleDiagramControl(notificationService, websocketSender, messenger, dashboardElementData),
+            DashboardElement.SingleValueDisplay => new SingleValueDisplayControl(notificationService, messenger, dashboardElementData),
             DashboardElement.ToggleSwitch => new ToggleSwitchControl(notificationService, messenger, dashboardElementData),
             DashboardElement.ValueChangesList => new ValueChangesListControl(notificationService, websocketSender, messenger, dashboardElementData),
-            DashboardElement.CircularGauge => new ValueGaugeControl(notificationService, messenger, dashboardElementData),
-            DashboardElement.Invalid => null,
+            DashboardElement.ValueGauge => new ValueGaugeControl(notificationService, messenger, dashboardElementData),
+            DashboardElement.Undefined => null,
             _ => null
         };
     }

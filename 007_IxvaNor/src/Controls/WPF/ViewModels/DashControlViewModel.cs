@@ -15,12 +15,8 @@ using SiMon_Common.Services.Notifications;
 using IxvaNor.Library;
 using IxvaNor.Library.Events;
 using IxvaNor.Library.Interfaces;
-using IxvaNor.Library.Messages;
 using IxvaNor.Library.Models;
-using IxvaNor.Library.Models.Elements;
-using IxvaNor.Library.Models.Elements.Base;
 using IxvaNor.Library.Models.Enums;
-using IxvaNor.Library.Models.Properties.ValueViewerProperties;
 using IxvaNor.Library.Services;
 using IxvaNor.Library.Utilites;
 using IxvaNor.Library.Utilites.Converter;
@@ -33,7 +29,6 @@ using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using System.Windows.Media;
-using SimpleAppEnums = GalreRio.Models.Enums;
 using ThinkSharp.FeatureTouring.Models;
 using ThinkSharp.FeatureTouring.Navigation;
 
@@ -260,7 +255,7 @@ public partial class DashControlViewModel : DashControlViewModelBase
 		if (dashboardElementDoesntFit)
 		{
 			var message = "No space for this element here!";
-			if (AppSettings.Language == AppLanguage.German)
+			if (AppSettings.Language == AppLanguage.Deutsch)
 				message = "Hier ist kein Platz für dieses Element";
 
 			if (AppSettings.ShowInfoNotifications)
@@ -475,7 +470,7 @@ public partial class DashControlViewModel : DashControlViewModelBase
 			var dkToCreate = new clsDataKonfig()
 			{
 				sName = sName,
-				valuetyp = clsDataKonfig.DataKonfigTyp.ValueDashboard
+				valuetyp = clsDataKonfig.DataKonfigTyp._String
 			};
 
 			// An existing configuration with the same name is overwritten through
@@ -510,7 +505,7 @@ public partial class DashControlViewModel : DashControlViewModelBase
 
 			string? dkAsString = modWebsocket.SerialiseAndCompress(dkToCreateAsList);
 
-			Websocket?.SendSaveRequestAndWaitForAnswer(clsCacheBase.WebsocketMessageType.cDataKonfigToCacheListWithAction, 
+			Websocket?.SendSaveRequestAndWaitForAnswer(clsCacheBase.WebsocketMessageType.configsave_createdkscomp, 
 				dkAsString, 
 				_TokenSource.Token, 10, null, "v");
 
@@ -654,7 +649,7 @@ public partial class DashControlViewModel : DashControlViewModelBase
 			ShowNextButtonDefault = true,
 		};
 
-		if (AppSettings.Language == IxvaNor.Library.Models.Enums.AppLanguage.German)
+		if (AppSettings.Language == IxvaNor.Library.Models.Enums.AppLanguage.Deutsch)
 		{
 			_FeatureTour.Steps =
 			[

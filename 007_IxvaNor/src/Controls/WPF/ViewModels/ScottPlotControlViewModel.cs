@@ -16,7 +16,6 @@ using IxvaNor.Library.Interfaces;
 using IxvaNor.Library.Models;
 using IxvaNor.Library.Models.Enums;
 using IxvaNor.Library.Services;
-using IxvaNor.Library.Services.Enum;
 using IxvaNor.Library.ViewModels.Base;
 using System.Collections.Generic;
 using System.Globalization;
@@ -129,7 +128,7 @@ public partial class ScottPlotControlViewModel : ScottPlotControlViewModelBase
             ShowNextButtonDefault = true,
         };
 
-        if (AppSettings.Language == AppLanguage.de_DE)
+        if (AppSettings.Language == AppLanguage.Deutsch)
         {
             _FeatureTour.Steps =
             [

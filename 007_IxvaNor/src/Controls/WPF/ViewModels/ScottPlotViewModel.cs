@@ -15,23 +15,23 @@ using System.IO;
 using System.Windows.Forms;
 using IxvaNor.Library.Models.Enums;
 using IxvaNor.Library.ViewModels;
-using PrinoMex_Classes;
+using SiMon_Classes;
 using IxvaNor.Library.Interfaces;
 using System.Globalization;
 using ScottPlot.Plottables;
 using ScottPlot;
-using static PrinoMex_Classes.clsUser;
+using static SiMon_Classes.clsUser;
 using IxvaNor.Library.Events;
 using System;
-using PrinoMex_Common.Messages;
+using SiMon_Common.Messages;
 using System.Text.Json;
 using IxvaNor.Library;
-using PrinoMex_Common.Services.Notifications;
-using PrinoMex_Common.ReturnValues;
+using SiMon_Common.Services.Notifications;
+using SiMon_Common.ReturnValues;
 using ThinkSharp.FeatureTouring.Models;
 using ThinkSharp.FeatureTouring.Navigation;
 using IxvaNor.Library.ViewModels.Base;
-using PrinoMex_Common.Interfaces.Services;
+using SiMon_Common.Interfaces.Services;
 
 namespace IxvaNor.Controls.WPF.ViewModels
 {
@@ -39,7 +39,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
     {
         #region Fields
 
-        private readonly IPrinomexDialogService _DialogService;
+        private readonly ISimonDialogService _DialogService;
 
         private readonly ILogger _Logger;
         private readonly IMessenger _Messenger;
@@ -160,7 +160,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
 
 
-        public ScottPlotViewModel(Cache cache, IPrinomexDialogService dialogService, IMessenger messenger, ILogger logger, ILocalStorageService localStorageService, ILanguageProvider languageProvider, INotificationManagerService notificationService, IDashboardElementFactory dashboardElementFactory)
+        public ScottPlotViewModel(Cache cache, ISimonDialogService dialogService, IMessenger messenger, ILogger logger, ILocalStorageService localStorageService, ILanguageProvider languageProvider, INotificationManagerService notificationService, IDashboardElementFactory dashboardElementFactory)
         {
             // Shows an empty string when the assembly has no version.
             AssemblyVersion = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version?.ToString() ?? "";
@@ -551,11 +551,11 @@ namespace IxvaNor.Controls.WPF.ViewModels
             {
                 switch (item.valuetyp)
                 {
-                    // DKs whose valuetyp is write or one of the two adjacent enum values are left
+                    // DKs holding text (string, XAML or date) have no values to plot and are left
                     // out of the selectable list. Everything else is added.
-                    case clsDataKonfig.DataKonfigTyp.write - 1:
-                    case clsDataKonfig.DataKonfigTyp.write:
-                    case clsDataKonfig.DataKonfigTyp.write + 1:
+                    case clsDataKonfig.DataKonfigTyp._String:
+                    case clsDataKonfig.DataKonfigTyp._XAML:
+                    case clsDataKonfig.DataKonfigTyp._DateTime:
                         break;
                     default:
                         list.Add(item);
@@ -825,7 +825,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
             // ShowNextButton for steps 01 and 02 is evaluated when the tour is built, so it
             // reflects whether a configuration or an element already exists at start.
-            if (AppSettings.Language == AppLanguage.german)
+            if (AppSettings.Language == AppLanguage.Deutsch)
             {
                 _FeatureTour.Steps = [
                     
@@ -895,9 +895,9 @@ namespace IxvaNor.Controls.WPF.ViewModels
         [RelayCommand]
         private void SwapLanguage()
         {
-            var chosenLanguage = AppLanguage.english;
-            if (AppSettings.Language == AppLanguage.english)
-                chosenLanguage = AppLanguage.german;
+            var chosenLanguage = AppLanguage.English;
+            if (AppSettings.Language == AppLanguage.English)
+                chosenLanguage = AppLanguage.Deutsch;
 
             AppSettings.ChangeLanguage(chosenLanguage);
             SettingPropertyChanged("language_id", (int)chosenLanguage);
@@ -1038,7 +1038,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
                 _Messenger.Send(busyMessage);
 
                 var configurationListAsJson = FileHandler.SaveToJson(configurations);
-                var compressedJson = configurationListAsJson.CompressString();
+                var compressedJson = modWebsocket.CompressString(configurationListAsJson);
 
                 // While ghost writing, the configuration is stored under the impersonated user's
                 // name instead of the logged-in user's.
@@ -1047,7 +1047,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
                 var dkToCreate = new clsDataKonfig
                 {
                     sName = $"xVV_{userName}_GlobalConfig",
-                    valuetyp = clsDataKonfig.DataKonfigTyp.write
+                    valuetyp = clsDataKonfig.DataKonfigTyp._String
                 };
                 // If a DK with this name is already cached, the value is posted to it and the
                 // method returns. Otherwise a create request carrying the compressed JSON in
@@ -1065,8 +1065,8 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
                 dkToCreate.LastValue = compressedJson;
                 var dkToCreateAsList = new List<clsDataKonfig>(1) { dkToCreate };
-                var dkAsString = dkToCreateAsList.SerialiseAndCompress();
-                _Cache.WebsocketSender?.SendSaveRequestAndWaitForAnswer(clsCacheBase.WebsocketMessageType.createDK, dkAsString, _TokenSource.Token, 10, null, "v");
+                var dkAsString = modWebsocket.SerialiseAndCompress(dkToCreateAsList);
+                _Cache.WebsocketSender?.SendSaveRequestAndWaitForAnswer(clsCacheBase.WebsocketMessageType.configsave_createdkscomp, dkAsString, _TokenSource.Token, 10, null, "v");
 
                 ShowGenericSuccess("Global config saved", "Globale Konfiguration gespeichert");
 
@@ -1095,7 +1095,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
             var dk = DataHandler.GetConfigDKFromCache(_Cache, user.Benutzername, "xVV_");
             var json = "";
             if (dk != null)
-                json = dk.LastValue.DecompressString();
+                json = modWebsocket.DecompressString(dk.LastValue);
 
             var diagramData = FileHandler.LoadConfigurationFromJson(json);
             diagramData.Add(config);
@@ -1842,7 +1842,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
             if (!_InitDone || !ShowInfoNotifications)
                 return;
 
-            if (AppSettings.Language == AppLanguage.english)
+            if (AppSettings.Language == AppLanguage.English)
                 NotificationService?.ShowInformation("", english, TextNotificationArgs.Headerless);
             else
                 NotificationService?.ShowInformation("", german, TextNotificationArgs.Headerless);
@@ -1853,7 +1853,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
             if (!_InitDone || !ShowInfoNotifications)
                 return;
 
-            if (AppSettings.Language == AppLanguage.english)
+            if (AppSettings.Language == AppLanguage.English)
                 NotificationService?.ShowSuccess("", english, TextNotificationArgs.Headerless);
             else
                 NotificationService?.ShowSuccess("", german, TextNotificationArgs.Headerless);
@@ -1864,7 +1864,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
         /// </summary>
         public void ShowGenericError(string english, string german)
         {
-            if (AppSettings.Language == AppLanguage.english)
+            if (AppSettings.Language == AppLanguage.English)
                 NotificationService?.ShowError("", english, TextNotificationArgs.Headerless);
             else
                 NotificationService?.ShowError("", german, TextNotificationArgs.Headerless);
@@ -1872,7 +1872,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
         private async Task<QuestionNotificationResult> ShowGenericYesNoCancel(string english, string german)
         {
-            if (AppSettings.Language == AppLanguage.english)
+            if (AppSettings.Language == AppLanguage.English)
             {
                 return await ShowYesNoCancelAsync("", english, TextNotificationArgs.Headerless);
             }

@@ -18,7 +18,7 @@ public class DashboardElementTypeToStringConverter : IValueConverter
 
         // The checks run in order and the first matching interface wins, so an element that
         // implements several gets the label of the earliest one listed.
-        if (value is IScottPlotViewModel) { if (isDeutsch) returnString = "Anmerkung"; else returnString = "Annotation"; }
+        if (value is IAnnotationElement) { if (isDeutsch) returnString = "Anmerkung"; else returnString = "Annotation"; }
         else if (value is IPieChartElement) { if (isDeutsch) returnString = "Kuchendiagramm"; else returnString = "Pie chart"; }
         else if (value is IPortionsGaugeElement) { if (isDeutsch) returnString = "Skalenanzeige (%)"; else returnString = "Gauge (%)"; }
         else if (value is ISimpleDiagramElement) { if (isDeutsch) returnString = "Einfaches Diagramm"; else returnString = "Simple diagram"; }

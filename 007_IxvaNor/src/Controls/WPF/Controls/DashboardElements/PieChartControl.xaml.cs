@@ -89,7 +89,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
                         DashControlViewModelBase.AddAnnotationToPlot(_WpfPlot.Plot, "Empty");
                     }
                     else {
-                        var colors = new Palettes.Microcharts();
+                        var colors = new ScottPlot.Palettes.Microcharts();
                         var slices = new List<PieSlice>();
 
                         for (int i = 0; i < DataKonfigs.Count; ++i) {

@@ -172,7 +172,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
                             datapointDescription ??= dataKonfig.sName;
                             signal.LegendText = datapointDescription;
 
-                            _Signals.Add(dataKonfig.sName, new(result.Dates, result.Values, signal));
+                            _Signals.Add(dataKonfig.sName, new(result.Dates, result.Values, signal, true));
                         }
                     }
 

@@ -47,7 +47,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
 
         // private fields
         private bool _IsResizing = false;
-        private ResizeDirection _ResizeDirection = ResizeDirection.none;
+        private ResizeDirection _ResizeDirection = ResizeDirection.None;
         public IAsyncRelayCommand<clsDataKonfig> RemoveDataKonfigCommand { get; }
 
 
@@ -136,7 +136,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
         {
             // A press starts a resize only in edit mode, with resizing allowed and the pointer on
             // an edge found by the last mouse move.
-            if (!(_ResizeDirection != ResizeDirection.none && AllowResize) || !IsEditMode) return;
+            if (!(_ResizeDirection != ResizeDirection.None && AllowResize) || !IsEditMode) return;
             _IsResizing = true;
             // Resize distances are measured in parent coordinates, because the tile's own origin
             // and size change while it is being resized.
@@ -255,20 +255,20 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
             if (x_move)
             {
                 var x_sign = Math.Sign(vector.X);
-                if (_ResizeDirection is ResizeDirection.left or ResizeDirection.bottom_left || 
-                    _ResizeDirection == ResizeDirection.top_left)
-                    x_change = TryResizeHorizontally(ResizeDirection.left, -x_sign);
+                if (_ResizeDirection is ResizeDirection.Left or ResizeDirection.BottomLeft || 
+                    _ResizeDirection == ResizeDirection.TopLeft)
+                    x_change = TryResizeHorizontally(ResizeDirection.Left, -x_sign);
                 else
-                    x_change = TryResizeHorizontally(ResizeDirection.right, x_sign);
+                    x_change = TryResizeHorizontally(ResizeDirection.Right, x_sign);
             }
             if (y_move)
             {
                 var y_sign = Math.Sign(vector.Y);
-                if (_ResizeDirection is ResizeDirection.top or ResizeDirection.top_right || 
-                    _ResizeDirection == ResizeDirection.top_left)
-                    y_change = TryResizeVertically(ResizeDirection.top, -y_sign);
+                if (_ResizeDirection is ResizeDirection.Top or ResizeDirection.TopRight || 
+                    _ResizeDirection == ResizeDirection.TopLeft)
+                    y_change = TryResizeVertically(ResizeDirection.Top, -y_sign);
                 else
-                    y_change = TryResizeVertically(ResizeDirection.bottom, y_sign);
+                    y_change = TryResizeVertically(ResizeDirection.Bottom, y_sign);
             }
             // The anchor moves only on an axis whose step was accepted, so a rejected step at the
             // min or max keeps the distance building instead of dropping it.
@@ -324,15 +324,15 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
             bool top = pos.Y <= _EdgeThickness;
             bool bottom = pos.Y >= ActualHeight - _EdgeThickness;
 
-            if (left && top) return ResizeDirection.top_left;
-            if (right && top) return ResizeDirection.top_right;
-            if (left && bottom) return ResizeDirection.bottom_left;
-            if (right && bottom) return ResizeDirection.bottom_right;
-            if (left) return ResizeDirection.left;
-            if (right) return ResizeDirection.right;
-            if (top) return ResizeDirection.top;
-            if (bottom) return ResizeDirection.bottom;
-            return ResizeDirection.none;
+            if (left && top) return ResizeDirection.TopLeft;
+            if (right && top) return ResizeDirection.TopRight;
+            if (left && bottom) return ResizeDirection.BottomLeft;
+            if (right && bottom) return ResizeDirection.BottomRight;
+            if (left) return ResizeDirection.Left;
+            if (right) return ResizeDirection.Right;
+            if (top) return ResizeDirection.Top;
+            if (bottom) return ResizeDirection.Bottom;
+            return ResizeDirection.None;
         }
         /// <summary>
         /// gets a mouse icon for the resize direction
@@ -342,15 +342,15 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
         {
             return direction switch
             {
-                ResizeDirection.left => Cursors.SizeWE,
-                ResizeDirection.right => Cursors.SizeWE,
-                ResizeDirection.top => Cursors.SizeNS,
-                ResizeDirection.bottom => Cursors.SizeNS,
-                ResizeDirection.top_left => Cursors.SizeNWSE,
-                ResizeDirection.top_right => Cursors.SizeNESW,
-                ResizeDirection.bottom_left => Cursors.SizeNESW,
-                ResizeDirection.bottom_right => Cursors.SizeNWSE,
-                ResizeDirection.none => null,
+                ResizeDirection.Left => Cursors.SizeWE,
+                ResizeDirection.Right => Cursors.SizeWE,
+                ResizeDirection.Top => Cursors.SizeNS,
+                ResizeDirection.Bottom => Cursors.SizeNS,
+                ResizeDirection.TopLeft => Cursors.SizeNWSE,
+                ResizeDirection.TopRight => Cursors.SizeNESW,
+                ResizeDirection.BottomLeft => Cursors.SizeNESW,
+                ResizeDirection.BottomRight => Cursors.SizeNWSE,
+                ResizeDirection.None => null,
                 _ => throw new ArgumentOutOfRangeException(nameof(direction)),
             };
         }
