@@ -122,6 +122,8 @@ Public Class clsLogin
                 {"passwort", SecureStrings.ConvertToUnsecureString(password)}
                                }
             jobjekt = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(socket.GetActiveClient.WebSocketServiceID, "userlogin", "", callbackGuid, "value", d, socket.GetWSBase)
+            ' Set before sending, so a reply that arrives before the send returns still matches.
+            _CurrentCallback = callbackGuid
             socket.SendWebSocket(jobjekt)
             Return callbackGuid
         Catch ex As Exception
@@ -141,6 +143,8 @@ Public Class clsLogin
                 {"passwort", password}
                                }
             jobjekt = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(socket.GetActiveClient.WebSocketServiceID, "userlogin", "", callbackGuid, "value", d, socket.GetWSBase)
+            ' Set before sending, so a reply that arrives before the send returns still matches.
+            _CurrentCallback = callbackGuid
             socket.SendWebSocket(jobjekt)
             Return callbackGuid
         Catch ex As Exception
