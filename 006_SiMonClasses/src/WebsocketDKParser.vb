@@ -37,9 +37,9 @@ Public Class WebsocketDKParser
             Dim i As Integer = outputSplittedData.Length - 1
             Dim parsedDate As DateTime
 
-            ' Uses the current culture, not the websocket culture. A value whose last segment
+            ' Read in the websocket culture the date was written in. A value whose last segment
             ' happens to look like a date is taken as the timestamp.
-            If DateTime.TryParse(temp, parsedDate) Then
+            If DateTime.TryParse(temp, _WebsocketCulture, Globalization.DateTimeStyles.None, parsedDate) Then
                 i -= 1
                 outputDate = parsedDate
             End If

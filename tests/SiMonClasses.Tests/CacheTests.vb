@@ -78,7 +78,7 @@ Public Class CacheTests
         Assert.False(WebsocketDKParser.ParseRealTimeDK("Temp|1", cache, dk, value, stamp, parts))
         cache.DKCacheAdd(IntegerDK("Temp", "0"))
 
-        Assert.True(WebsocketDKParser.ParseRealTimeDK("Temp|a|b|2024-05-01 10:30:00", cache, dk, value, stamp, parts))
+        Assert.True(WebsocketDKParser.ParseRealTimeDK("Temp|a|b|01.05.2024 10:30:00", cache, dk, value, stamp, parts))
         Assert.Same(cache.NewDKCacheDictionary("Temp"), dk)
         Assert.Equal("a|b", value)
         Assert.Equal(New Date(2024, 5, 1, 10, 30, 0), stamp)

@@ -127,11 +127,11 @@ namespace IxvaNor.Library.Models
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 
-            format = "hh:mm:ss";
+            format = "HH:mm:ss";
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 
-            format = "dd/MM/yyyy hh:mm";
+            format = "dd/MM/yyyy HH:mm";
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 
@@ -139,11 +139,11 @@ namespace IxvaNor.Library.Models
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 
-            format = "yyyy-MM-dd hh:mm:ss";
+            format = "yyyy-MM-dd HH:mm:ss";
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 
-            format = "yyyy-MM-dd hh:mm";
+            format = "yyyy-MM-dd HH:mm";
             if (DateTime.TryParseExact(input, format, null, System.Globalization.DateTimeStyles.None, out _))
                 return format;
 

@@ -421,7 +421,7 @@ namespace IxvaNor.Library.Models
                 for (dt = from; dt < to; dt = dt.AddDays(1 / divider))
                 {
                     oaDt = dt.ToOADate();
-                    var matching = result.Dates.Where(x => x >= oaDt && x < oaDt + 1 / divider);
+                    var matching = result.Dates.Where(x => x >= oaDt && x < dt.AddDays(1 / divider).ToOADate());
                     if (matching.Any())
                     {
                         var maxDate = matching.Max();
@@ -477,7 +477,7 @@ namespace IxvaNor.Library.Models
 
                     foreach (var date in result.result.Dates)
                     {
-                        if (date >= t && date < t + 1 / divider)
+                        if (date >= t && date < d.AddDays(1 / divider).ToOADate())
                         {
                             datesInDay.Add(date);
                             found = true;

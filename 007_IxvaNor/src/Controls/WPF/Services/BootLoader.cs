@@ -89,7 +89,7 @@ public class BootLoader
         _Services.AddSingleton<ICredentialService, DefaultCredentialService>();
         _Services.AddSingleton<ICredentialHandler, WindowsCredentialHandler>();
         _Services.AddSingleton<ILogger>(new clsSimpleLogger("ValueViewer", true, true, clsMainLogger.LoggerPlatform.WPF));
-        _Services.AddSingleton<ILanguageProvider, LanguageProvider>();
+        _Services.AddSingleton<ILanguageProvider>(LanguageProvider.Instance);
         _Services.AddSingleton<IDispatcherService, WindowsDispatcherService>();
         _Services.AddSingleton<IProfileStringService, ProfileStringService>();
         _Services.AddSingleton<IDashboardElementFactory, DashboardElementFactory>();
