@@ -101,6 +101,16 @@ namespace WebSockets.Server
 
             Dispose();
         }
+
+        // A closed connection leaves the router's list, so its network can take a new host at once.
+        public override void Dispose()
+        {
+            lock (SimonRouterOpenConnections.OpenConnections)
+            {
+                SimonRouterOpenConnections.OpenConnections.Remove(this);
+            }
+            base.Dispose();
+        }
  
         public override void Respond()
         {   

@@ -132,10 +132,6 @@ namespace WebSockets.Server
 					{
 						if (_openConnections.Remove(service, out var serviceData)) serviceData.Dispose();
 					}
-					if (service is SiMonRouterWebSocketService routerService)
-					{
-						lock (SimonRouterOpenConnections.OpenConnections) SimonRouterOpenConnections.OpenConnections.Remove(routerService);
-					}
 					service.Dispose();
 				}
 				tcpClient.Close();
