@@ -495,14 +495,13 @@ Partial Public MustInherit Class clsCacheBase
                         existDK.valueChangeRange = DK_LastValue.valueChangeRange
                         existDK.valueChangeTimeRange = DK_LastValue.valueChangeTimeRange
                         existDK.valuetyp = DK_LastValue.valuetyp
-                        existDK.LastValue = DK_LastValue.LastValue
+                        existDK.SerialisationLastValue = DK_LastValue.SerialisationLastValue
 
                     Else
                         ' The ID is reset only for configurations that are not already in the
                         ' dictionary. Matched ones keep their own ID.
                         DK_LastValue.ID = 0
-                        TrySync(Sub()
-                                End Sub, context)
+                        TrySync(Sub() DKCacheAdd(DK_LastValue), context)
 
                     End If
                 Next

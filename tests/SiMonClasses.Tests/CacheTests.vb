@@ -15,6 +15,9 @@ Public Class CacheTests
         source.CachedSchemaXAML.Add(New clsSchemaXAML With {.sName = "Main", .bXAML = "<Grid/>"})
         source.AddOrChangeXNSystem("IName", "Host1")
         source.DKCacheAdd(IntegerDK("Temp", "21"))
+        Dim level As New clsDataKonfig With {.sName = "Level", .valuetyp = clsDataKonfig.DataKonfigTyp._Numeric, .Einheit = "m"}
+        level.lastvaluenumeric = 21.5
+        source.DKCacheAdd(level)
         Dim folder = NewTempFolder()
         source.ExportUsers(folder, encrypter)
         source.ExportSchemas(folder, myEncrypter:=encrypter)
@@ -24,14 +27,19 @@ Public Class CacheTests
     End Function
 
     <Theory>
-    <InlineData(False)>
-    <InlineData(True)>
-    Public Sub ExportThenStartImport_FillsAFreshCache(encrypt As Boolean)
+    <InlineData(False, False)>
+    <InlineData(True, False)>
+    <InlineData(False, True)>
+    Public Sub ExportThenStartImport_BringsBackEveryEntry(encrypt As Boolean, holdsTheDataPoints As Boolean)
+        CultureInfo.CurrentCulture = CultureInfo.GetCultureInfo("en-US")
         Dim folder = ExportSample(If(encrypt, Key("pw"), Nothing))
         Assert.Equal(Not encrypt, File.ReadAllText(Path.Combine(folder, "Benutzer.txt")).Contains("anna"))
 
         Dim target = NewCache()
-        target.DKCacheAdd(IntegerDK("Temp", "0"))
+        If holdsTheDataPoints Then
+            target.DKCacheAdd(IntegerDK("Temp", "0"))
+            target.DKCacheAdd(New clsDataKonfig With {.sName = "Level", .valuetyp = clsDataKonfig.DataKonfigTyp._Numeric})
+        End If
         Dim failed As String = ""
         Assert.True(target.StartImport(folder, Not encrypt, "pw", Nothing, failed))
         Assert.Equal("", failed)
@@ -41,6 +49,10 @@ Public Class CacheTests
         Assert.Equal("<Grid/>", Assert.Single(target.CachedSchemaXAML).bXAML)
         Assert.Equal("Host1", target.GetXNSystemEntry("IName").WERTTEXT)
         Assert.Equal("21", target.NewDKCacheDictionary("Temp").LastValue)
+        Dim level = target.NewDKCacheDictionary("Level")
+        Assert.Equal(clsDataKonfig.DataKonfigTyp._Numeric, level.valuetyp)
+        Assert.Equal("m", level.Einheit)
+        Assert.Equal(21.5, level.lastvaluenumeric)
     End Sub
 
     <Fact>
