@@ -77,7 +77,10 @@ Public Class clsHostLogin
         Dim loginRequest As clsLogin = New clsLogin(socket, _TimeoutInterval, _SendMessages, "SiMonLogin", options) 'use a separate sub-class for the login-request
 
         'With the login-request we authenticate and we trigger another login-request to fetch the host-info. This confirms the login and refreshes the screens
-        Return loginRequest.SendAndWaitForLoginRequest(socket, username, password)
+        Dim result = loginRequest.SendAndWaitForLoginRequest(socket, username, password)
+        ' A failed login hands no socket back either, so it is closed here as on the connect-failure path.
+        If Not result.WasSuccessful Then socket.ManuallyClose()
+        Return result
     End Function
 
     Public Function TryLogin(socket As IWebsocket, username As String, password As String, Optional options As clsHostLoginOptions = Nothing) As clsHostLoginResultArgs Implements IHostLogin.TryLogin
@@ -100,7 +103,10 @@ Public Class clsHostLogin
         Dim loginRequest As clsLogin = New clsLogin(socket, _TimeoutInterval, _SendMessages, "SiMonLogin", options) 'use a separate sub-class for the login-request
 
         'With the login-request we authenticate and we trigger another login-request to fetch the host-info. This confirms the login and refreshes the screens
-        Return loginRequest.SendAndWaitForLoginRequest(socket, username, password)
+        Dim result = loginRequest.SendAndWaitForLoginRequest(socket, username, password)
+        ' A failed login hands no socket back either, so it is closed here as on the connect-failure path.
+        If Not result.WasSuccessful Then socket.ManuallyClose()
+        Return result
     End Function
 
     Private Function GetConnection(isRemote As Boolean, hostname As String, Optional hostport As Int32 = 80, Optional options As clsHostLoginOptions = Nothing) As IWebsocket

@@ -17,6 +17,7 @@ Partial Public MustInherit Class clsCacheBase
         Dim collections = cache.GetDKCacheDictionaries()
         '********************************************************************************************
         UpdateCollectionsIfKeyExists(collections, data, "datenpunkte", Nothing)
+        cache.NewDKCacheDictionary.TryGetValue("@OnStartUp", cache.xNetDKOnStartUp)
 
         'SchemaXAML
         UpdateCollectionIfKeyExists(cache.CachedSchemaXAML, data, "schemaxaml", logger:=Nothing)

@@ -100,6 +100,23 @@ public class HostTests : IClassFixture<LoopbackHost>, IDisposable
     }
 
     [Fact]
+    public void ReloadRequest_EndsWithTheHostsStartUpValue_OrWhenCancelled()
+    {
+        var sender = (clsWebsocketSenderBase)_Sender;
+        Assert.True(sender.SendReloadHostRequestAndWaitUntilFinished(CancellationToken.None, 10));
+        Assert.Equal("1", _Cache.xNetDKOnStartUp.LastValue);
+        Assert.False(sender.SendReloadHostRequestAndWaitUntilFinished(new CancellationToken(true), 10));
+    }
+
+    [Fact]
+    public void ImageRequest_FillsTheCachedImagesWithTheHostsBinaries()
+    {
+        var images = _Cache.CachedImages.ToList();
+        Assert.True(_Sender.RequestImageBinariesAndWaitForAnswer(images, CancellationToken.None, 10));
+        Assert.Equal([[1, 2, 3], [4, 5]], images.Select(i => i.Binary));
+    }
+
+    [Fact]
     public async Task MeterAnalysis_TurnsHourlyReadingsIntoDailyConsumption()
     {
         var meter = new MeterInstance(new MeterBasis(_Cache.GetDKFromCacheBySname("Meter")!), 2024, 5, null, Aggregation.Sum, AggregationLevel.Daily, AggregationWeekdays.AllDays);

@@ -14,7 +14,7 @@ namespace IxvaNorLibrary.Tests;
 /// <summary>
 /// A router (004's WebServer) on a free loopback port with the host stand-in joined as the host of a fresh network. Its
 /// data: "a" = 100..109 and "b" = 0,10..90 once a minute from 2024-05-01 10:00, "Meter" read every hour from 2024-05-01
-/// to 05-04 00:00 (rising 1 an hour on the 1st, 2 on the 2nd, 3 on the 3rd). One viewer ("anna") is logged in through 010's
+/// to 05-04 00:00 (rising 1 an hour on the 1st, 2 on the 2nd, 3 on the 3rd); images 1 = {1,2,3} and 2 = {4,5}. One viewer ("anna") is logged in through 010's
 /// login service and joined as 007's MainViewModel.Login joins it: Cache, WebsocketHandler and its sender, init request.
 /// </summary>
 public sealed class LoopbackHost : IDisposable
@@ -36,7 +36,8 @@ public sealed class LoopbackHost : IDisposable
         var minutes = Enumerable.Range(0, 10).Select(i => Start.AddMinutes(i)).ToList();
         var hours = Enumerable.Range(0, 73).Select(h => (new DateTime(2024, 5, 1).AddHours(h), (double)Enumerable.Range(0, h).Sum(k => k / 24 + 1)));
         File.WriteAllText(_DataFile, $"{{users:[{{name:'anna',password:'pw',type:'Admin'}}],datapoints:[" +
-            $"{Series("a", minutes.Select((t, i) => (t, 100.0 + i)))},{Series("b", minutes.Select((t, i) => (t, 10.0 * i)))},{Series("Meter", hours)}]}}");
+            $"{Series("a", minutes.Select((t, i) => (t, 100.0 + i)))},{Series("b", minutes.Select((t, i) => (t, 10.0 * i)))},{Series("Meter", hours)}]," +
+            "images:[{id:1,name:'one.png',base64:'AQID'},{id:2,name:'two.png',base64:'BAU='}]}");
         var logger = new WebSocketLogger();
         _Server = new WebServer(new ServiceFactory(null, logger), logger);
         int port = _Server.Listen();

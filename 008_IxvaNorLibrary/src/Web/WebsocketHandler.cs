@@ -25,6 +25,7 @@ public class WebsocketHandler : clsWebsocketHandlerBase
         // Requests
         Handler.Add("requestdkscomp", RequestDKsComp);
         Handler.Add("requestdiagrammcomp", HandleRequestDiagrammComp);
+        Handler.Add("requestimagebinaries", HandleRequestImageBinaries);
         // Realtime
         Handler.Add("realtimedk", RealTimeDK);
         Handler.Add("realtimedkbase64", RealTimeDKBase64);
@@ -75,6 +76,14 @@ public class WebsocketHandler : clsWebsocketHandlerBase
         // A callback id with no matching or null entry is ignored, so the values are dropped.
         if (cache.CachedCallBacks.TryGetValue(callBackId, out var callBackHandler) && callBackHandler != null)
             callBackHandler.ReturnValue = queue;
+    }
+
+    private static void HandleRequestImageBinaries(clsWebsocketRequestArgs args)
+    {
+        // The images with their binaries go to the waiting callback, as the diagram values do.
+        var images = TryReadDataDecompressAndDeserialize<List<clsBilder>>(args.DataItem, "value");
+        if (args.Cache.CachedCallBacks.TryGetValue(args.CallBackID.ToString(), out var callBackHandler) && callBackHandler != null)
+            callBackHandler.ReturnValue = images;
     }
 
     internal void RequestInitConfigCompressed(clsWebsocketRequestArgs args)
