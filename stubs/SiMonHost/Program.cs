@@ -52,6 +52,7 @@ namespace SiMonHost
         private Dictionary<string, List<clsValueDate>> _Values;
         private List<clsBilder> _Images;
         private Dictionary<long, byte[]> _Binaries;
+        private readonly Dictionary<string, long> _IDs = new();
         private long _NextID;
         private IWebsocket _Socket;
 
@@ -60,7 +61,7 @@ namespace SiMonHost
             _DataFile = dataFile;
             _Handlers = new(StringComparer.OrdinalIgnoreCase)
             {
-                [WebsocketMessageType.configrequestinitconfigcomp.GetEnumDescription()] = j => Reply(j, "", new JObject { ["datenpunkte"] = Compress(_DKs.Values), ["bilder"] = Compress(_Images) }),
+                [WebsocketMessageType.configrequestinitconfigcomp.GetEnumDescription()] = j => Reply(j, "", new JObject { ["datenpunkte"] = Compress(_DKs.Values), ["benutzer"] = Compress(_Users), ["bilder"] = Compress(_Images) }),
                 [WebsocketMessageType.viewerrequestdkscomp.GetEnumDescription()] = j => Reply(j, Compress(_DKs.Values)),
                 [WebsocketMessageType.viewerrequestdiagrammcomp.GetEnumDescription()] = j => Reply(j, Compress(DiagramValues((string)j["value"]))),
                 [WebsocketMessageType.viewerrequestimagebinaries.GetEnumDescription()] = j => Reply(j, Compress(ImageBinaries((string)j["value"]))),
@@ -98,13 +99,17 @@ namespace SiMonHost
             }).ToList();
             _DKs = new();
             _Values = new();
-            _NextID = 0;
             foreach (var p in data["datapoints"])
             {
                 var dk = Add(new clsDataKonfig { sName = (string)p["name"], valuetyp = Enum.Parse<clsDataKonfig.DataKonfigTyp>("_" + (string)p["type"]),
                                                  Einheit = (string)p["unit"] ?? "", bez = (string)p["description"] ?? "" });
                 foreach (var v in p["values"] ?? new JArray())
-                    Record(dk, v["value"].Type is JTokenType.Float or JTokenType.Integer ? ((double)v["value"]).ToWebsocketString() : (string)v["value"], (DateTime)v["time"]);
+                    Record(dk, v["value"].Type switch
+                    {
+                        JTokenType.Float or JTokenType.Integer => ((double)v["value"]).ToWebsocketString(),
+                        JTokenType.Date => ((DateTime)v["value"]).ToWebsocketString(),
+                        _ => (string)v["value"]
+                    }, (DateTime)v["time"]);
             }
             Record(Add(new clsDataKonfig { sName = StartUpDK, valuetyp = clsDataKonfig.DataKonfigTyp._Integer }), "1", DateTime.Now);
             var images = data["images"] ?? new JArray();
@@ -114,7 +119,8 @@ namespace SiMonHost
 
         private clsDataKonfig Add(clsDataKonfig dk)
         {
-            dk.ID = ++_NextID;
+            // A name keeps its ID across reloads, so no data point takes an ID the viewers know for another.
+            dk.ID = _IDs.TryGetValue(dk.sName, out var id) ? id : _IDs[dk.sName] = ++_NextID;
             _DKs[dk.sName] = dk;
             _Values[dk.sName] = new();
             return dk;

@@ -1099,7 +1099,10 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
             var diagramData = FileHandler.LoadConfigurationFromJson(json);
             diagramData.Add(config);
-            await SaveGlobalConfigToDK(diagramData);
+            var ghostWritingUserName = GhostWritingUserName;
+            GhostWritingUserName = user.Benutzername;
+            try { await SaveGlobalConfigToDK(diagramData); }
+            finally { GhostWritingUserName = ghostWritingUserName; }
         }
 
         [RelayCommand]
