@@ -80,6 +80,17 @@ public class HostTests : IClassFixture<LoopbackHost>, IDisposable
     }
 
     [Fact]
+    public async Task Formula_TakesARepeatedVariableOnce()
+    {
+        var template = FormulaProvider.GetInstance(null!).CreateAndValidateTemplate("[a]*[a]+[b]");
+        var formula = new FormulaInstance("[a]*[a]+[b]", template, false, ValueMatchingType.Minute, template.Variables);
+
+        var result = await DataHandler.GetInstance(null).TryAddAndFetch(formula, formula.Name, LoopbackHost.Start, LoopbackHost.Start.AddMinutes(10), _Sender, _Messenger, CancellationToken.None);
+
+        Assert.Equal(Enumerable.Range(0, 10).Select(i => (100.0 + i) * (100 + i) + 10 * i), result.Values);
+    }
+
+    [Fact]
     public async Task Chart_PutsTheFetchedSeriesOnItsPlot()
     {
         var chart = new TestChart(_Cache, _Sender, new DiagramData())

@@ -42,6 +42,27 @@ public class LocalTests : IDisposable
     }
 
     [Fact]
+    public async Task Chart_DrawsACsvThatCoversItsWindow()
+    {
+        string file = Path.GetTempFileName(), content = "#Timestamp;Value\n2024-01-01 10:00:00;1\n2024-01-01 12:00:00;2,5\n2024-01-01 14:00:00;3";
+        File.WriteAllText(file, content);
+        var csv = new CsvImportData(content, null!, name: "csv-" + Guid.NewGuid(), sourcePath: file) { IsSaved = true };
+        var chart = new TestChart(new Cache(), null, new DiagramData())
+        {
+            DateFrom = new(new DateTime(2024, 1, 1, 11, 0, 0), null!, null, true),
+            DateTo = new(new DateTime(2024, 1, 1, 13, 0, 0), null!, null, true),
+        };
+        chart.AddData(csv);
+
+        await chart.RegeneratePlot(false);
+
+        var container = Assert.Single(chart.SignalPlots);
+        Assert.Contains(container.Plottable, chart.PlotControl.Plot.GetPlottables());
+        Assert.Equal([1, 2.5, 3], container.Ys);
+        File.Delete(file);
+    }
+
+    [Fact]
     public void Layout_SavedAsJson_LoadsIntoANewChart()
     {
         var from = new DateTime(2024, 5, 1, 10, 0, 0);

@@ -19,8 +19,10 @@ namespace IxvaNor.Library.Models
             List<string> containingVariables = new List<string>();
             Regex regex = VariablesInsideBrackets();
             MatchCollection matches = regex.Matches(formulaText);
+            // Each variable is a parameter once, as in FormulaProvider's template.
             foreach (Match match in matches)
-                containingVariables.Add(match.Groups[1].Value);
+                if (!containingVariables.Contains(match.Groups[1].Value))
+                    containingVariables.Add(match.Groups[1].Value);
             if (containingVariables.Count > 0)
             {
                 string formula = formulaText.Replace("[", "").Replace("]", "");

@@ -383,6 +383,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
 
         if(dk != null) await CreateContainer(dk, result.Values, result.Dates);
         if(formula != null) await CreateContainer(formula, result);
+        if(csvImportData != null) await CreateContainer(csvImportData);
 
         return true;
     }
