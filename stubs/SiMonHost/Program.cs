@@ -53,7 +53,6 @@ namespace SiMonHost
         private List<clsBilder> _Images;
         private Dictionary<long, byte[]> _Binaries;
         private readonly Dictionary<string, long> _IDs = new();
-        private long _NextID;
         private IWebsocket _Socket;
 
         public HostStandIn(string dataFile)
@@ -120,7 +119,7 @@ namespace SiMonHost
         private clsDataKonfig Add(clsDataKonfig dk)
         {
             // A name keeps its ID across reloads, so no data point takes an ID the viewers know for another.
-            dk.ID = _IDs.TryGetValue(dk.sName, out var id) ? id : _IDs[dk.sName] = ++_NextID;
+            dk.ID = _IDs.TryGetValue(dk.sName, out var id) ? id : _IDs[dk.sName] = _IDs.Count + 1;
             _DKs[dk.sName] = dk;
             _Values[dk.sName] = new();
             return dk;
