@@ -289,6 +289,10 @@ namespace WebSockets.Server
             var hosts = clientsOnNetwork.FirstOrDefault(item => item.IsHost);
             if (hosts == null) return;
 
+            // a host on another network may only be reached if it allows the sender's network
+            if (inputData.TargetNetwork != inputData.MyWebSocketService.Network && !inputData.MyWebSocketService.SiMonAllowsNetwork(inputData.MyWebSocketService.Network, hosts))
+                return;
+
             SendMessage(inputData, hosts);
 
         }
