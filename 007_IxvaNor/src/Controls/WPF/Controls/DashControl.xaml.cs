@@ -37,7 +37,7 @@ namespace IxvaNor.Controls.WPF.Controls
     public partial class DashControl : UserControl
     {
         /// <summary>
-        /// Set when DashGrid_Drop or ConfirmButton_Click has already placed the element. The code
+        /// Set when DashGrid_Drop has already placed the element. The code
         /// after DoDragDrop and DashboardElement_DragginElementFinished then clears it and returns,
         /// so the element is not added a second time.
         /// </summary>
@@ -407,7 +407,7 @@ namespace IxvaNor.Controls.WPF.Controls
             }
             await element.AddDataKonfig(_DkToAdd, description);
             await vm.AddDashboardElement(element, _Position.Value);
-            _DropHandledBySelf = true;
+            _DropHandledBySelf = false;
         }
 
         private async void DashGrid_SizeChanged(object sender, SizeChangedEventArgs e)
