@@ -28,6 +28,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
         /// without refetching.
         /// </summary>
         private Dictionary<string, SimpleSignalWrapper> _Signals = [];
+        private readonly SemaphoreSlim _RegenerateLock = new(1, 1);
         #endregion
 
         #region [Constructor]
@@ -108,7 +109,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
                     dNewXs[^1] = dLastValueTime;
 
                     Array.Copy(dYs, 1, dNewYs, 0, dYs.Length - 1);
-                    dNewYs[^1] = double.Parse(dataKonfig.LastValue);
+                    if (!double.TryParse(dataKonfig.LastValue, out double dLastValue))
+                        continue;
+                    dNewYs[^1] = dLastValue;
 
                     // The old plottable is replaced by one built on the new arrays, keeping its
                     // colour and legend text.
@@ -126,8 +129,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
             });
         }
         public override async Task Regenerate() {
+            await _RegenerateLock.WaitAsync();
             try {
-                await Dispatcher.InvokeAsync(new Action(async () =>
+                await await Dispatcher.InvokeAsync(new Func<Task>(async () =>
                 {
                     var plot = _WpfPlot.Plot;
 
@@ -182,6 +186,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
             }
             catch (Exception ex) {
                 NotificationService?.ShowError("", ex.Message, TextNotificationArgs.Headerless);
+            }
+            finally {
+                _RegenerateLock.Release();
             }
         }
         #endregion
