@@ -109,17 +109,19 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
         }
 
         /// <summary>
-        /// Adds the newest value of the selected config at the top. Only the selected config is
-        /// read, whichever config raised the event.
+        /// Adds the newest value of the selected config at the top.
         /// </summary>
         protected override void ValueChanged(object sender, PropertyChangedEventArgs e)
         {
             // Before any fetch has succeeded there is no list to update, so the event is ignored.
             if (_SelectedDataKonfig == null || _DisplayedList == null) return;
+            // Events from configs that are not selected are ignored.
+            if (!ReferenceEquals(sender, _SelectedDataKonfig)) return;
 
             Dispatcher.Invoke(() =>
             {
-                var item = new DateValuePair(value: Convert.ToDouble(_SelectedDataKonfig.LastValue), date: _SelectedDataKonfig.get_lastvalueupdate(true));
+                if (!double.TryParse(_SelectedDataKonfig.LastValue, out double value)) return;
+                var item = new DateValuePair(value: value, date: _SelectedDataKonfig.get_lastvalueupdate(true));
                 _DisplayedList.Insert(0, item);
                 // Removing the last entry keeps the count constant, so the list acts as a rolling
                 // window. If the list was empty, the item just inserted is removed again.
@@ -137,10 +139,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
         {
             try
             {
-                // An async lambda cast to Action is fire-and-forget. The await here ends once the
-                // lambda reaches its first await, and exceptions thrown inside it never reach this
-                // catch.
-                await Dispatcher.InvokeAsync(new Action(async () =>
+                // The async lambda returns a Task that is awaited here as well, so the work has
+                // finished and its exceptions reach this catch.
+                await await Dispatcher.InvokeAsync(new Func<Task>(async () =>
                 {
                     if (DataKonfigs.Count == 0)
                     {
@@ -177,8 +178,10 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
                         // and values.
                         LabelTextBlock.Text = $"{description} {dk.Einheit}";
 
-                        // This replaces the list only on success. If the fetch fails, the previous
-                        // config's rows stay under the new label.
+                        // The list is cleared first and replaced only on success. If the fetch
+                        // fails, the list stays empty under the new label.
+                        _DisplayedList = null;
+                        ValuesItemsControl.ItemsSource = null;
                         await FetchDataForChangesList(dk);
 
                     }
