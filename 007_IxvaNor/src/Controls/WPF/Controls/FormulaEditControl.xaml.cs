@@ -147,10 +147,10 @@ public partial class FormulaEditControl : UserControl
     if (e.OriginalSource is not TextBlock textBlock) return;
     var data = textBlock?.DataContext;
     if (data == null) return;
-    // The dragged text is darkened for the drag; only a drop onto a text block in this list resets
-    // it to transparent.
+    // The dragged text is darkened for the drag and reset to transparent when the drag ends.
     textBlock.Background = Brushes.Black;
     DragDrop.DoDragDrop(DataSourceItemsControl, data, DragDropEffects.Move);
+    textBlock.Background = Brushes.Transparent;
   }
 
   private void DataSourceItemsControl_Drop(object sender, DragEventArgs e)
