@@ -297,7 +297,7 @@ namespace IxvaNor.Controls.WPF.Controls
         {
           if (tag is not int selectedMonth) return;
           _SelectedMonth = selectedMonth;
-          await LoadDays(vm, selectedTimespan, now, selectedMonth == currentMonth);
+          await LoadDays(vm, selectedTimespan, now, isCurrentYear && selectedMonth == currentMonth);
         }, isCurrentYear == false || selectedMonth <= currentMonth);
         _SelectionWrapPanel.Children.Add(btnM1);
       }
