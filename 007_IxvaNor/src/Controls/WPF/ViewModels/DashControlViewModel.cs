@@ -734,8 +734,8 @@ public partial class DashControlViewModel : DashControlViewModelBase
 	}
 
 	/// <summary>
-	/// CloseIf calls GoNext and GoNextIf calls Close, so each behaves opposite to its name.
+	/// CloseIf calls Close and GoNextIf calls GoNext when the current step matches.
 	/// </summary>
-	protected override void CloseIf(string matchingID) => TourNavigator.IfCurrentStepEquals(matchingID).GoNext();
-	protected override void GoNextIf(string matchingID) => TourNavigator.IfCurrentStepEquals(matchingID).Close();
+	protected override void CloseIf(string matchingID) => TourNavigator.IfCurrentStepEquals(matchingID).Close();
+	protected override void GoNextIf(string matchingID) => TourNavigator.IfCurrentStepEquals(matchingID).GoNext();
 }

@@ -182,9 +182,9 @@ public partial class ScottPlotControlViewModel : ScottPlotControlViewModelBase
     }
 
     /// <summary>
-    /// Whenever the current step's ID equals matchingID, the navigator closes the tour.
+    /// Whenever the current step's ID equals matchingID, the navigator moves the tour on.
     /// </summary>
-    protected override void GoNextIf(string? matchingID) => TourNavigator!.IfCurrentStepEquals(matchingID!).Close();
+    protected override void GoNextIf(string? matchingID) => TourNavigator!.IfCurrentStepEquals(matchingID!).GoNext();
     #endregion
 
     #region Popup
