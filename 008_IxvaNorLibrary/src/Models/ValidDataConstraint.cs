@@ -24,8 +24,8 @@ namespace IxvaNor.Library.Models
             var values = input.Values;
             var dates = input.Dates;
 
-            // Average throws on an empty array, so an active constraint needs at least one value.
-            var mean = values.Average();
+            // Average throws on an empty array, so an empty input skips it and yields an empty result.
+            var mean = values.Length > 0 ? values.Average() : 0;
 
             var standardDeviation = values.Select(x => Math.Pow(x - mean, 2)).Sum();
             // Population standard deviation, dividing by N. For 2, 4, 4, 4, 5, 5, 7, 9: mean 5,
