@@ -140,4 +140,14 @@ public class LocalTests : IDisposable
             else await (await SQLiteLocalStorageHandler.Instance).DBConn.Table<clsStringStringKeyVal>().DeleteAsync(x => x.Key == key);
         }
     }
+
+    [Fact]
+    public void MeterAverages_PutTheFirstHourOfTheYearInTheFirstSlot_AndAnEmptyRangePassesTheConstraint()
+    {
+        var jan1 = new DateTime(2024, 1, 1);
+        var year = MeterCalculationsProvider.CreateAverageYear([5, 7], [jan1.ToOADate(), jan1.AddHours(1).ToOADate()], AggregationLevel.Hourly);
+        Assert.Equal([5, 7, 0], year.Values[..3]);
+
+        Assert.Empty(new ValidDataConstraint { IsActive = true }.ValidateValues(new([], [], false)).Values);
+    }
 }

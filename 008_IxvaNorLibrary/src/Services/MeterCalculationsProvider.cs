@@ -69,7 +69,7 @@ namespace IxvaNor.Library.Services {
                     DateTime date when aggregationLevel == AggregationLevel.Monthly => date.Month,
                     DateTime date when aggregationLevel == AggregationLevel.Weekly => System.Globalization.ISOWeek.GetWeekOfYear(date),
                     DateTime date when aggregationLevel == AggregationLevel.Daily => date.DayOfYear,
-                    DateTime date when aggregationLevel == AggregationLevel.Hourly => ((date.DayOfYear - 1) * 24) + date.Hour, // X- Use -1 since first index of an array is 0.
+                    DateTime date when aggregationLevel == AggregationLevel.Hourly => ((date.DayOfYear - 1) * 24) + date.Hour + 1, // X- Keys start at 1, like the other levels.
                     DateTime date => throw new NotImplementedException(),
                 };
 
