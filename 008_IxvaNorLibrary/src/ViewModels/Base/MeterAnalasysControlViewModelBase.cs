@@ -546,7 +546,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
     {
         if (Cache == null) return;
         ResetPlot();
-        foreach (var meter in SelectedMeters)
+        foreach (var meter in SelectedMeters.ToList())
         {
             // The return value is discarded, so this line is only useful for any side effects it
             // has.
@@ -797,7 +797,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
 
     /// <summary>
     /// Produces 1-based ticks sized for the longest possible period: 24 hours a day, 744 hours a
-    /// month (31×24), 8760 hours a year (365×24), 31 or 365 days, and 53 weeks.
+    /// month (31×24), 8784 hours a year (366×24), 31 or 366 days, and 53 weeks.
     /// </summary>
     protected static Tick[] GetTicksForBar(AggregationLevel seslectedAggregationLevel, bool isMonthIteration, bool isDayIteration)
     {
@@ -816,7 +816,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
                 }
                 else
                 {
-                    for (int h = start; h <= 8760; h++) ticks.Add(new(h, h.ToString()));
+                    for (int h = start; h <= 8784; h++) ticks.Add(new(h, h.ToString()));
                 }
                 return ticks.ToArray();
             case AggregationLevel.Daily:
@@ -826,7 +826,7 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
                 }
                 else
                 {
-                    for (int d = start; d <= 365; d++) ticks.Add(new(d, d.ToString()));
+                    for (int d = start; d <= 366; d++) ticks.Add(new(d, d.ToString()));
                 }
                 return ticks.ToArray();
             case AggregationLevel.Weekly:
