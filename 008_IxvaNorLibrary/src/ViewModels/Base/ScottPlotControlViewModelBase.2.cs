@@ -298,7 +298,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             inputValue = LineYValue!;
 
         // Commas become dots so that both "1,5" and "1.5" parse as 1.5 under InvariantCulture.
-        inputValue = inputValue.Replace(',', '.');
+        inputValue = inputValue?.Replace(',', '.') ?? "";
 
         if (inputValue.IsNullOrWhiteSpace())
             return;
