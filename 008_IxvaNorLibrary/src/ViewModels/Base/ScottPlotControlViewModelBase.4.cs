@@ -502,9 +502,9 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
                 else
                 {
                     if (foundMatchingIndex >= container.Ys.Length)
-                        ysAdjusted.Add(Math.Abs(foundMatchingIndex) - 1);
-
-                    ysAdjusted.Add(container.Ys[Math.Abs(foundMatchingIndex)]);
+                        ysAdjusted.Add(container.Ys[container.Ys.Length - 1]);
+                    else
+                        ysAdjusted.Add(container.Ys[Math.Abs(foundMatchingIndex)]);
                 }
             }
 
