@@ -94,13 +94,13 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             {
                 foreach (IPlotContainer plot in allPlots)
                 {
-                    if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null)
+                    if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null && plot.Ys.Length > 0)
                         maxXValue = plot.Ys.Max();
                 }
             }
             else
             {
-                foreach (double[] values in allPlots.Where(x => x.Ys is not null).Select(x => x.Ys))
+                foreach (double[] values in allPlots.Where(x => x.Ys is not null && x.Ys.Length > 0).Select(x => x.Ys))
                 {
                     if (maxXValue is null || maxXValue < values.Max())
                         maxXValue = values.Max();
@@ -165,13 +165,13 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             {
                 foreach (IPlotContainer plot in allPlots)
                 {
-                    if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null)
+                    if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null && plot.Ys.Length > 0)
                         minXValue = plot.Ys.Min();
                 }
             }
             else
             {
-                foreach (double[] values in allPlots.Where(x => x.Ys is not null).Select(x => x.Ys))
+                foreach (double[] values in allPlots.Where(x => x.Ys is not null && x.Ys.Length > 0).Select(x => x.Ys))
                 {
                     if (minXValue is null || minXValue > values.Min())
                         minXValue = values.Min();
