@@ -71,7 +71,7 @@ bool Answer(Stream stream, string method, string[] path, System.Collections.Spec
             return Send(stream, 200, "OK");
         case ("GET", ["images", "json"]):
             return Send(stream, 200, images.Select(i => new { i.Id, RepoTags = new[] { $"{i.Repo}:{i.Tag}" }, RepoDigests = new[] { $"{i.Repo}@{i.Id}" },
-                Created = i.Created.ToUnixTimeSeconds(), Labels = new Dictionary<string, string>(), ParentId = "", Size = 0, Containers = -1 }));
+                Created = i.Created.ToUnixTimeSeconds(), Labels = (Dictionary<string, string>?)null, ParentId = "", Size = 0, Containers = -1 }));
         case ("POST", ["images", "create"]):
             var tag = query["tag"] ?? "latest";
             var image = new Image(query["fromImage"]!, tag, "sha256:" + Hex($"{query["fromImage"]}:{tag}"));

@@ -114,7 +114,7 @@ namespace SiMon_Common.Services.Docker
 
                     // The version label stands in for the tag because the digest form holds no
                     // tag, e.g. "mssql/server" with label "2022" becomes "mssql/server:2022".
-                    if (image.Labels.TryGetValue("org.opencontainers.image.version", out string? versionValue))
+                    if (image.Labels is not null && image.Labels.TryGetValue("org.opencontainers.image.version", out string? versionValue))
                     {
                         imageName = imageName + ':' + versionValue;
                     }
@@ -290,7 +290,7 @@ namespace SiMon_Common.Services.Docker
             try
             {
                 ContainerExecCreateResponse execution = await this._Client.Exec.ExecCreateContainerAsync(containerID, execParams, token);
-                MultiplexedStream stream = await this._Client.Exec.StartAndAttachContainerExecAsync(execution.ID, tty: false, token);
+                using MultiplexedStream stream = await this._Client.Exec.StartAndAttachContainerExecAsync(execution.ID, tty: false, token);
 
                 (string stdOutput, string stdError) = await stream.ReadOutputToEndAsync(token);
 
