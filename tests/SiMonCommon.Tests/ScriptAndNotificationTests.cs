@@ -37,4 +37,12 @@ public class ScriptAndNotificationTests
         Assert.Equal(QuestionNotificationResult.Cancel, other.WaitForSelection());
         Assert.Empty(manager.Notifications);
     }
+
+    [Fact]
+    public void ActivityLog_KeepsTheAddedEntries()
+    {
+        var log = new TracingActivityLogService();
+        log.AddToActivityLog("Dashboard saved");
+        Assert.Equal("Dashboard saved", Assert.Single(log.ActivityLogItems).Message);
+    }
 }

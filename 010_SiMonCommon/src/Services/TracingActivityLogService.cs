@@ -6,10 +6,9 @@ using System;
 namespace SiMon_Common.Services {
     public class TracingActivityLogService : IActivityLogService {
         /// <summary>
-        /// The getter builds a new empty collection on every access, so added items are never kept
-        /// and reads always see an empty list.
+        /// The collection is created once and keeps every added item.
         /// </summary>
-        public ObservableCollection<clsDateString> ActivityLogItems => new ObservableCollection<clsDateString>();
+        public ObservableCollection<clsDateString> ActivityLogItems { get; } = new ObservableCollection<clsDateString>();
 
         public void AddToActivityLog(string activityMessage, MessagePriority priority = MessagePriority.info, bool refreshView = true) {
             AddToActivityLog(new clsDateString(activityMessage, DateTime.Now, priority), refreshView);
