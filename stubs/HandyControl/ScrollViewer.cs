@@ -1,5 +1,5 @@
 // Stand-in for HandyControl's ScrollViewer (the HandyControl package, not served here); not part of this project.
-// 007 only needs the type (a template part); it scrolls as WPF's ScrollViewer does.
+// IxvaNor only needs the type (a template part); it scrolls as WPF's ScrollViewer does.
 using System.Windows.Markup;
 
 [assembly: XmlnsDefinition("https://handyorg.github.io/handycontrol", "HandyControl.Controls")]

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Each test runs a router (004's WebServer) on a free loopback port and the host stand-in joined to it as the host of a
+''' Each test runs a router (WebSockets.Server's WebServer) on a free loopback port and the host stand-in joined to it as the host of a
 ''' fresh network, with one user and one data point; the viewer side is GalreRio's own.
 ''' </summary>
 Public Class HostLoginTests
@@ -65,7 +65,7 @@ Public Class HostLoginTests
     Public Async Function RequestDiagramData_ReturnsTheValuesOfTheAskedWindow() As Task
         Dim socket = Await LoggedInSocket()
         Dim cache = NewCache()
-        ' What 008's handler does with the answer: hand the values to the waiting callback.
+        ' What IxvaNor.Library's handler does with the answer: hand the values to the waiting callback.
         AddHandler socket.JObjectReceived, Sub(s, j)
                                                If j.Value(Of String)("m") <> "requestdiagrammcomp" Then Return
                                                cache.CachedCallBacks(j.Value(Of String)("c_id")).ReturnValue = New ConcurrentQueue(Of clsValueDate)(

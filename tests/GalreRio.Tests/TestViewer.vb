@@ -1,5 +1,5 @@
 ''' <summary>
-''' The viewer's pieces that live in other parts (008's cache, sender and handler), as small as the tests need: clsCacheBase
+''' The viewer's pieces that live in other parts (IxvaNor.Library's cache, sender and handler), as small as the tests need: clsCacheBase
 ''' runs through a runtime proxy (its MustOverride members throw if called), the sender only names its init request.
 ''' </summary>
 Friend Module TestViewer

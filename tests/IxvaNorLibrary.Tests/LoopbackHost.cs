@@ -12,10 +12,10 @@ using Xunit;
 namespace IxvaNorLibrary.Tests;
 
 /// <summary>
-/// A router (004's WebServer) on a free loopback port with the host stand-in joined as the host of a fresh network. Its
+/// A router (WebSockets.Server's WebServer) on a free loopback port with the host stand-in joined as the host of a fresh network. Its
 /// data: "a" = 100..109 and "b" = 0,10..90 once a minute from 2024-05-01 10:00, "Meter" read every hour from 2024-05-01
-/// to 05-04 00:00 (rising 1 an hour on the 1st, 2 on the 2nd, 3 on the 3rd); images 1 = {1,2,3} and 2 = {4,5}. One viewer ("anna") is logged in through 010's
-/// login service and joined as 007's MainViewModel.Login joins it: Cache, WebsocketHandler and its sender, init request.
+/// to 05-04 00:00 (rising 1 an hour on the 1st, 2 on the 2nd, 3 on the 3rd); images 1 = {1,2,3} and 2 = {4,5}. One viewer ("anna") is logged in through SiMon_Common's
+/// login service and joined as IxvaNor's MainViewModel.Login joins it: Cache, WebsocketHandler and its sender, init request.
 /// </summary>
 public sealed class LoopbackHost : IDisposable
 {

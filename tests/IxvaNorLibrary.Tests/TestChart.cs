@@ -9,7 +9,7 @@ using SiMon_Classes;
 namespace IxvaNorLibrary.Tests;
 
 /// <summary>
-/// 008's chart as 007's ScottPlotControlViewModel builds it, on a headless plot control instead of the WPF control; the
+/// IxvaNor.Library's chart as IxvaNor's ScottPlotControlViewModel builds it, on a headless plot control instead of the WPF control; the
 /// window-only members (clipboard, pop-out, mouse events, feature tour) do nothing.
 /// </summary>
 internal sealed class TestChart(clsCacheBase cache, IWebsocketSender? sender, DiagramData data)

@@ -1,7 +1,7 @@
 Imports Castle.DynamicProxy
 
 ''' <summary>
-''' clsCacheBase is MustInherit and its concrete cache (008's Cache) lives in another part, so the tests
+''' clsCacheBase is MustInherit and its concrete cache (IxvaNor.Library's Cache) lives in another part, so the tests
 ''' run the base class's own code through a runtime proxy; its MustOverride members throw if called.
 ''' </summary>
 Friend Module TestCache

@@ -19,7 +19,7 @@ internal static class TestSupport
     private static readonly ProxyGenerator _Generator = new();
 
     /// <summary>
-    /// clsCacheBase is abstract and its concrete cache lives in 008, so the base class runs through a proxy.
+    /// clsCacheBase is abstract and its concrete cache lives in IxvaNor.Library, so the base class runs through a proxy.
     /// </summary>
     public static clsCacheBase NewCache() => _Generator.CreateClassProxy<clsCacheBase>();
 

@@ -2,7 +2,7 @@ Imports Castle.DynamicProxy
 
 Public Class HostInstanceTests
 
-    ''' <summary>An IHostInstance whose Status is the given one; 003 holds only the contract.</summary>
+    ''' <summary>An IHostInstance whose Status is the given one; SiMon_Host.Instance holds only the contract.</summary>
     Private Class StatusInterceptor
         Implements IInterceptor
         Public Status As HostInstanceStatus
