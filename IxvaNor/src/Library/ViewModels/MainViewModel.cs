@@ -221,8 +221,7 @@ public partial class MainViewModel : ViewModelBase
     {
         // The code "01" together with the text tells the receiver that the close was asked for by
         // the logout button.
-        CloseControlRequestMessage m = new CloseControlRequestMessage("01", "Logout Button was pressed");
-        Messenger.Send(m);
+        Messenger.Send(new CloseControlRequestMessage("01", "Logout Button was pressed"));
     }
 
     /// <summary>
@@ -321,17 +320,15 @@ public partial class MainViewModel : ViewModelBase
         AllowGhostWriting = AppSettings.IsAdminUser;
         CurrentContent = new ScottPlotViewModel(_Cache, DialogService, Messenger, _Logger, LocalStorageService, LanguageProvider, NotificationService, DashboardElementFactory);
 
-        ScottPlotViewModel? viewModel = CurrentContent;
-
-        if (viewModel is ScottPlotViewModel mixedContent)
+        if (CurrentContent is ScottPlotViewModel content)
         {
             // With an empty cache dictionary the content exists but has no configurations assigned
             // and no profile set.
             if (_Cache.NewDKCacheDictionary.Count == 0)
                 return;
 
-            SetConfig(mixedContent, _Cache, UserProfile.LoginName);
-            mixedContent.UserProfile = UserProfile;
+            SetConfig(content, _Cache, UserProfile.LoginName);
+            content.UserProfile = UserProfile;
         }
     }
 
@@ -348,9 +345,7 @@ public partial class MainViewModel : ViewModelBase
         if (VVConfigDK != null)
             configString = modWebsocket.DecompressString(VVConfigDK.LastValue);
 
-        ObservableCollection<ConfigurationContainer> configurations = FileHandler.LoadConfigurationFromJson(configString);
-
-        vm.Configurations = configurations;
+        vm.Configurations = FileHandler.LoadConfigurationFromJson(configString);
     }
 
     #endregion RelayCommands

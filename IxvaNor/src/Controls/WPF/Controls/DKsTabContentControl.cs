@@ -113,8 +113,8 @@ public partial class DKsTabContentControl : UserControl
       _DkContextMenu.Tag = signalContainer;
     else if (e.PlotContainer is StackedLinePlotContainer stackedContainer)
       _DkContextMenu.Tag = stackedContainer;
-    else if (e.PlotContainer is ScatterPlotContainer scatterTag)
-      _DkContextMenu.Tag = scatterTag;
+    else if (e.PlotContainer is ScatterPlotContainer scatterContainer)
+      _DkContextMenu.Tag = scatterContainer;
 
     _DkContextMenu.IsOpen = true;
     _DkContextMenu.Show();

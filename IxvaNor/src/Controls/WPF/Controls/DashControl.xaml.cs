@@ -86,22 +86,22 @@ namespace IxvaNor.Controls.WPF.Controls
             if (GetTemplateChild("PART_DragThumb") is Thumb thumb)
                 thumb.DragDelta += DragThumb_DragDelta;
 
-            if (GetTemplateChild("PART_AnnotationBorder") is Border border)
-                border.MouseMove += AnnotationBorder_MouseMove;
-            if (GetTemplateChild("PART_PieChartBorder") is Border border2)
-                border2.MouseMove += PieChartBorder_MouseMove;
-            if (GetTemplateChild("PART_ValueGaugeBorder") is Border border3)
-                border3.MouseMove += ValueGaugeBorder_MouseMove;
-            if (GetTemplateChild("PART_PortionsGaugeBorder") is Border border4)
-                border4.MouseMove += PortionsGaugeBorder_MouseMove;
-            if (GetTemplateChild("PART_ValueDisplayBorder") is Border border5)
-                border5.MouseMove += ValueDisplayBorder_MouseMove;
-            if (GetTemplateChild("PART_ToggleSwitchBorder") is Border border6)
-                border6.MouseMove += ToggleSwitchBorder_MouseMove;
-            if (GetTemplateChild("PART_ValueChangeListBorder") is Border border7)
-                border7.MouseMove += ValueChangeListBorder_MouseMove;
-            if (GetTemplateChild("PART_SimpleDiagramBorder") is Border border8)
-                border8.MouseMove += SimpleDiagramBorder_MouseMove;
+            if (GetTemplateChild("PART_AnnotationBorder") is Border annotationBorder)
+                annotationBorder.MouseMove += AnnotationBorder_MouseMove;
+            if (GetTemplateChild("PART_PieChartBorder") is Border pieChartBorder)
+                pieChartBorder.MouseMove += PieChartBorder_MouseMove;
+            if (GetTemplateChild("PART_ValueGaugeBorder") is Border valueGaugeBorder)
+                valueGaugeBorder.MouseMove += ValueGaugeBorder_MouseMove;
+            if (GetTemplateChild("PART_PortionsGaugeBorder") is Border portionsGaugeBorder)
+                portionsGaugeBorder.MouseMove += PortionsGaugeBorder_MouseMove;
+            if (GetTemplateChild("PART_ValueDisplayBorder") is Border valueDisplayBorder)
+                valueDisplayBorder.MouseMove += ValueDisplayBorder_MouseMove;
+            if (GetTemplateChild("PART_ToggleSwitchBorder") is Border toggleSwitchBorder)
+                toggleSwitchBorder.MouseMove += ToggleSwitchBorder_MouseMove;
+            if (GetTemplateChild("PART_ValueChangeListBorder") is Border valueChangeListBorder)
+                valueChangeListBorder.MouseMove += ValueChangeListBorder_MouseMove;
+            if (GetTemplateChild("PART_SimpleDiagramBorder") is Border simpleDiagramBorder)
+                simpleDiagramBorder.MouseMove += SimpleDiagramBorder_MouseMove;
         }
 
         /// <summary>
@@ -141,20 +141,20 @@ namespace IxvaNor.Controls.WPF.Controls
         {
             if (_DragPreviewGrid == null || DataContext is not DashControlViewModel vm) return;
 
-            object? temp;
+            object? droppedData;
 
-            temp = e.Data.GetData(typeof(Controls.DashboardElements.AnnotationControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.PieChartControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.PortionsGaugeControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.SingleValueDisplayControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueChangesListControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.SimpleDiagramControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueGaugeControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ToggleSwitchControl));
+            droppedData = e.Data.GetData(typeof(Controls.DashboardElements.AnnotationControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.PieChartControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.PortionsGaugeControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.SingleValueDisplayControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueChangesListControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.SimpleDiagramControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueGaugeControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ToggleSwitchControl));
 
             // Anything that is not a dashboard element, such as a data point, gets no preview, and
             // any earlier preview is cleared.
-            if (temp is not BaseDashboardElement dashboardElement)
+            if (droppedData is not BaseDashboardElement dashboardElement)
             {
                 _DragPreviewGrid.Visibility = Visibility.Hidden;
                 _DragPreviewGrid.Children.Clear();
@@ -339,27 +339,27 @@ namespace IxvaNor.Controls.WPF.Controls
             if (DataContext is not DashControlViewModel vm || _DragPreviewGrid == null) return;
             _DragPreviewGrid.Children.Clear();
 
-            object? temp;
+            object? droppedData;
 
-            temp = e.Data.GetData(typeof(Controls.DashboardElements.AnnotationControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.PieChartControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.PortionsGaugeControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.SingleValueDisplayControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueChangesListControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.SimpleDiagramControl));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueGaugeControl));
+            droppedData = e.Data.GetData(typeof(Controls.DashboardElements.AnnotationControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.PieChartControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.PortionsGaugeControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.SingleValueDisplayControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueChangesListControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.SimpleDiagramControl));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ValueGaugeControl));
             // The first type found wins, so the order of these lookups decides which payload is
             // used.
-            temp ??= e.Data.GetData(typeof(clsDataKonfig));
-            temp ??= e.Data.GetData(typeof(Controls.DashboardElements.ToggleSwitchControl));
+            droppedData ??= e.Data.GetData(typeof(clsDataKonfig));
+            droppedData ??= e.Data.GetData(typeof(Controls.DashboardElements.ToggleSwitchControl));
 
-            if (temp is IDashboardElement dashboardElement)
+            if (droppedData is IDashboardElement dashboardElement)
             {
                 await vm.AddDashboardElement(dashboardElement, e.GetPosition(vm.ColumnRowGrid));
                 await vm.RegenerateColumnsAndRows(_DragPreviewGrid);
                 _DropHandledBySelf = true;
             }
-            else if (temp is clsDataKonfig dk)
+            else if (droppedData is clsDataKonfig dk)
             {
                 var point = e.GetPosition(vm.ColumnRowGrid);
                 // If an existing element lies under the drop point, the data point is added to

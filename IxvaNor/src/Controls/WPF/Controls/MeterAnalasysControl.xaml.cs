@@ -58,8 +58,8 @@ namespace IxvaNor.Controls.WPF.Controls
       _MeterDataGrid = GetTemplateChild("PART_MeterDataGrid") as DataGrid;
       if(_MeterDataGrid != null) _MeterDataGrid.LostFocus += DataGrid_LostFocus;
 
-      if (GetTemplateChild("PART_MetersScrollViewer") is ScrollViewer meterLvlVw) meterLvlVw.PreviewMouseWheel += ScrollViewer_PreviewMouseWheel;
-      if (GetTemplateChild("PART_TimespanSelectionScrollViewer") is ScrollViewer agrLvlVw) agrLvlVw.PreviewMouseWheel += ScrollViewer_PreviewMouseWheel;
+      if (GetTemplateChild("PART_MetersScrollViewer") is ScrollViewer metersScrollViewer) metersScrollViewer.PreviewMouseWheel += ScrollViewer_PreviewMouseWheel;
+      if (GetTemplateChild("PART_TimespanSelectionScrollViewer") is ScrollViewer timespanSelectionScrollViewer) timespanSelectionScrollViewer.PreviewMouseWheel += ScrollViewer_PreviewMouseWheel;
 
       if (GetTemplateChild("PART_MeterListBorder") is Border meterListBorder)
       {
@@ -167,8 +167,7 @@ namespace IxvaNor.Controls.WPF.Controls
     [RelayCommand]
     private void MeterAddRemainingClick(RoutedEventArgs e)
     {
-      object obj = DataContext;
-      if (obj is not MeterAnalasysControlViewModel vm) return;
+      if (DataContext is not MeterAnalasysControlViewModel vm) return;
       // A meter counts as added when any selected entry refers to the same MeterBasis instance.
       var remainingMeters = vm.Meters.Where(x => !vm.SelectedMeters.Any(y => y.MeterInstance.MeterBasis == x));
       if(!remainingMeters.Any())

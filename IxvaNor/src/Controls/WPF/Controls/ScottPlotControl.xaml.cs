@@ -168,8 +168,7 @@ public class ScottPlotControl : UserControl
     /// </summary>
     private async void DropBorder_Drop(object sender, DragEventArgs e)
     {
-        var dataContext = DataContext;
-        if (dataContext is not ScottPlotControlViewModel viewModel)
+        if (DataContext is not ScottPlotControlViewModel viewModel)
             return;
 
         if (e.Data.GetData(typeof(clsDataKonfig)) is clsDataKonfig dataKonfig)
@@ -218,8 +217,7 @@ public class ScottPlotControl : UserControl
     /// </summary>
     private async void XDropBorder_Drop(object sender, DragEventArgs e)
     {
-        var dataContext = DataContext;
-        if (dataContext is not ScottPlotControlViewModel viewModel)
+        if (DataContext is not ScottPlotControlViewModel viewModel)
             return;
 
         if (e.Data.GetData(typeof(clsDataKonfig)) is clsDataKonfig dataKonfig)

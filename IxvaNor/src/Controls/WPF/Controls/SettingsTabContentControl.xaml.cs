@@ -24,8 +24,7 @@ public class SettingsTabContentControl : UserControl
 
     private async void Button_Click(object sender, RoutedEventArgs e)
     {
-        var dataContext = DataContext;
-        if (dataContext is not ScottPlotControlViewModel viewModel)
+        if (DataContext is not ScottPlotControlViewModel viewModel)
             return;
 
         // Passes true as the command parameter, unlike the drop handlers which call

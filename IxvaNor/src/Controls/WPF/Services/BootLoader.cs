@@ -56,9 +56,9 @@ public class BootLoader
     {
         IxvaNor.Library.Models.Cache cache = new IxvaNor.Library.Models.Cache();
 
-        ICredentialHandler _WindowsCredentialHandler = new WindowsCredentialHandler();
-        ICredentialService _CredentialService = new DefaultCredentialService(_WindowsCredentialHandler);
-        ILocalStorageService _LocalStorageService = new DefaultLocalStorageService(_CredentialService);
+        ICredentialHandler windowsCredentialHandler = new WindowsCredentialHandler();
+        ICredentialService credentialService = new DefaultCredentialService(windowsCredentialHandler);
+        ILocalStorageService localStorageService = new DefaultLocalStorageService(credentialService);
 
         // Host and both ports are passed as given; the two ports are the same here. The router is a
         // setting (environment variable VALUEVIEWER_ROUTER, "host[:port]") so a run can point the
@@ -67,8 +67,8 @@ public class BootLoader
         int routerPort = router.Length > 1 ? int.Parse(router[1]) : 80;
         IHostLoginService hostLoginService = new DefaultHostLoginService(router[0], routerPort, routerPort);
 
-        _Services.AddSingleton(_CredentialService);
-        _Services.AddSingleton(_LocalStorageService);
+        _Services.AddSingleton(credentialService);
+        _Services.AddSingleton(localStorageService);
         _Services.AddSingleton(hostLoginService);
 
         // Builds a throwaway provider only to resolve the instance registered just above.

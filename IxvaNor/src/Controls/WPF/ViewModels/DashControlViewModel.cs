@@ -620,12 +620,10 @@ public partial class DashControlViewModel : DashControlViewModelBase
 	{
 		if (AppSettings.Language == AppLanguage.English)
 		{
-			var result = await ShowYesNoCancelAsync("", english, TextNotificationArgs.Headerless);
-			return result;
+			return await ShowYesNoCancelAsync("", english, TextNotificationArgs.Headerless);
 		}
 
-		var result2 = await ShowYesNoCancelAsync("", german, TextNotificationArgs.Headerless);
-		return result2;
+		return await ShowYesNoCancelAsync("", german, TextNotificationArgs.Headerless);
 	}
 
 	private Task<QuestionNotificationResult> ShowYesNoCancelAsync(string header, string message, NotificationArgs? args)

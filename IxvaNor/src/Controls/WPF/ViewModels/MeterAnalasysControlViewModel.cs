@@ -75,9 +75,9 @@ namespace IxvaNor.Controls.WPF.ViewModels
                 Point pos = e.GetPosition(wpfPlot);
 
                 // convert to the same type of System.Drawing foo we had in WinForms:
-                var formArgs = new System.Drawing.Point((int)pos.X, (int)pos.Y);
+                var drawingPoint = new System.Drawing.Point((int)pos.X, (int)pos.Y);
 
-                MouseMove(formArgs); // reuse the same logic
+                MouseMove(drawingPoint); // reuse the same logic
             }
         }
 
@@ -107,9 +107,7 @@ namespace IxvaNor.Controls.WPF.ViewModels
             // SelectedMeters.
             workbook.AddWorksheet(this.MeterDataTable, "Data");
 
-            string path = saveFileDialog.FileName;
-
-            workbook.SaveAs(path);
+            workbook.SaveAs(saveFileDialog.FileName);
 
             this.ShowGenericSuccess("Successfully exported current meter analasys", "Aktuelle Zähleranalyse erfolgreich exportiert");
         }

@@ -477,18 +477,18 @@ namespace IxvaNor.Controls.WPF.ViewModels
         {
             try
             {
-                var dataRowsInputFlowDocument = new List<DiagramData>();
+                var configContentData = new List<DiagramData>();
                 foreach (IAnalysationViewModel element in AnalysationElements)
                 {
                     var data = DiagramData.InitializeData(element, _DashboardElementFactory);
                     if (data is null)
                         continue;
-                    dataRowsInputFlowDocument.Add(data);
+                    configContentData.Add(data);
                 }
 
                 // The JSON is built before the null check, so the selected container receives
                 // exactly the elements shown at this moment.
-                var json = FileHandler.SaveToJson(dataRowsInputFlowDocument);
+                var json = FileHandler.SaveToJson(configContentData);
                 
                 if (ConfigurationSelected == null)
                 {
@@ -1656,10 +1656,10 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
             PopUpIsOpen = true;
 
-            var dkToSearch = e.Formula.Name;
+            var formulaName = e.Formula.Name;
             // Formulas are matched by Name, so different formulas that share a name are hidden
             // together.
-            var otherPlots = AnalysationElements.Where(x => x is ScottPlotControlViewModel xvm && xvm.FormulaInstances.Any(x => x.Name == dkToSearch));
+            var otherPlots = AnalysationElements.Where(x => x is ScottPlotControlViewModel xvm && xvm.FormulaInstances.Any(x => x.Name == formulaName));
             foreach (var otherPlot in otherPlots)
                 otherPlot.ShowInPopOut = false;
         }
@@ -1679,9 +1679,9 @@ namespace IxvaNor.Controls.WPF.ViewModels
 
             PopUpIsOpen = true;
 
-            var dkToSearch = e.CsvData.Name;
+            var csvName = e.CsvData.Name;
             // CSV imports are matched by Name in the same way.
-            var otherPlots = AnalysationElements.Where(x => x is ScottPlotControlViewModel xvm && xvm.CsvData.Any(x => x.Name == dkToSearch));
+            var otherPlots = AnalysationElements.Where(x => x is ScottPlotControlViewModel xvm && xvm.CsvData.Any(x => x.Name == csvName));
             foreach (var otherPlot in otherPlots)
                 otherPlot.ShowInPopOut = false;
         }

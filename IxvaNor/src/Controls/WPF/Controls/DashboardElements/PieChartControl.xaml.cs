@@ -151,10 +151,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
                 _Pie.ExplodeFraction = .1;
 
                 foreach (var slice in _Pie.Slices) {
-                    var tmp = slice.LabelText;
-                    var lgq = slice.LegendText;
-                    slice.LabelText = lgq;
-                    slice.LegendText = tmp;
+                    var labelText = slice.LabelText;
+                    slice.LabelText = slice.LegendText;
+                    slice.LegendText = labelText;
                 }
 
                 _WpfPlot.Refresh();
@@ -171,10 +170,9 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements
                 _Pie.ExplodeFraction = 0;
 
                 foreach (var slice in _Pie.Slices) {
-                    var tmp = slice.LabelText;
-                    var lgq = slice.LegendText;
-                    slice.LabelText = lgq;
-                    slice.LegendText = tmp;
+                    var labelText = slice.LabelText;
+                    slice.LabelText = slice.LegendText;
+                    slice.LegendText = labelText;
                 }
 
                 _WpfPlot.Refresh();

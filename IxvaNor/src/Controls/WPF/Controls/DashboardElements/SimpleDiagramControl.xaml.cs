@@ -116,10 +116,10 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements {
                     // The old plottable is replaced by one built on the new arrays, keeping its
                     // colour and legend text.
                     _WpfPlot.Plot.Remove(signal.Value.Signal);
-                    var plot = DashControlViewModelBase.AddSignalXY(_WpfPlot.Plot, dNewXs, dNewYs, signal.Value.Signal.Color);
-                    plot.LegendText = signal.Value.Signal.LegendText;
+                    var newSignal = DashControlViewModelBase.AddSignalXY(_WpfPlot.Plot, dNewXs, dNewYs, signal.Value.Signal.Color);
+                    newSignal.LegendText = signal.Value.Signal.LegendText;
 
-                    signal.Value.Signal = plot;
+                    signal.Value.Signal = newSignal;
                     signal.Value.Xs = dNewXs;
                     signal.Value.Ys = dNewYs;
                 }
