@@ -17,7 +17,7 @@ public static class AppSettings
     public static AppLanguage Language { get; set; } = AppLanguage.English;
 
     public static string FormulaTemplatesJson { get; set; } = "";
-    public static int MaximumValuesPerFetch { get; set; } = 3500;
+    public static int MaximumValuesPerFetch { get; set; } = ValueViewerDefaults.MaximumValuesPerFetch;
 
     public static bool InterpolateMeterCalculationData { get; set; } = true;
 

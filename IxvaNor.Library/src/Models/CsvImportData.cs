@@ -59,9 +59,9 @@ namespace IxvaNor.Library.Models
             var lines = new List<(DateTime, double)>();
             // Splitting on both CR and LF with empty entries removed treats CRLF, LF and blank
             // lines alike.
-            var players = csvContent.Split(new char[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries);
+            var csvLines = csvContent.Split(new char[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries);
             var commentCount = 0;
-            foreach (var  line in players)
+            foreach (var  line in csvLines)
             {
                 if(line.StartsWith('#'))
                 {
@@ -104,12 +104,12 @@ namespace IxvaNor.Library.Models
 
             // The skip count excludes comment lines; with 10 lines, 2 comments and 7 points it
             // reports 1 skipped.
-            if(lines.Count != players.Length - commentCount && notificationManagerService is not null)
+            if(lines.Count != csvLines.Length - commentCount && notificationManagerService is not null)
             {
                 if (AppSettings.Language == Enums.AppLanguage.Deutsch)
-                    notificationManagerService.ShowInformation("", $"{(players.Length - commentCount) - lines.Count} Einträge wurde aufgrund von falscher Formatierung übersprungen", TextNotificationArgs.Headerless);
+                    notificationManagerService.ShowInformation("", $"{(csvLines.Length - commentCount) - lines.Count} Einträge wurde aufgrund von falscher Formatierung übersprungen", TextNotificationArgs.Headerless);
                 else
-                    notificationManagerService.ShowInformation("", $"{(players.Length - commentCount) - lines.Count} entries where skipped due to fals formatting", TextNotificationArgs.Headerless);
+                    notificationManagerService.ShowInformation("", $"{(csvLines.Length - commentCount) - lines.Count} entries where skipped due to fals formatting", TextNotificationArgs.Headerless);
             }
 
             return lines;

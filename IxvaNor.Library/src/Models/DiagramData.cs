@@ -46,20 +46,18 @@ namespace IxvaNor.Library.Models
             // adds whatever the factory returns for it.
             List<BaseDashboardElementData> dashData = wrapper.DashboardElements.Select(x => dashboardElementFactory.GetDashboardElementDataFromElement(x)).ToList();
 
-            var data = new DiagramData
+            return new DiagramData
             {
                 Title = wrapper.Title,
                 Height = wrapper.Height,
                 DashboardElements = dashData
             };
-
-            return data;
         }
         public static DiagramData InitializeData(MeterAnalasysControlViewModelBase wrapper)
         {
            
             // Meter snapshots fill only the meter fields; the chart fields keep their defaults.
-            var data = new DiagramData
+            return new DiagramData
             {
                 Title = wrapper.Title,
                 Height = wrapper.Height,
@@ -71,8 +69,6 @@ namespace IxvaNor.Library.Models
                 DaysIsSelected = wrapper.DaysIsSelected,
 
             };
-
-            return data;
         }
         public static DiagramData InitializeData(ScottPlotControlViewModelBase wrapper)
         {

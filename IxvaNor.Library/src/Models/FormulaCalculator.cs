@@ -359,14 +359,14 @@ namespace IxvaNor.Library.Models
 
                     foreach (var result in fetchingResults)
                     {
-                        var datesInDay = new List<double>();
+                        var datesInSlot = new List<double>();
                         bool found = false;
 
                         foreach (var date in result.result.Dates)
                         {
                             if (date >= t && date < t + 1.0 / (1.0 / (d.AddMonths(months) - d).TotalDays))
                             {
-                                datesInDay.Add(date);
+                                datesInSlot.Add(date);
                                 found = true;
                             }
                         }
@@ -377,7 +377,7 @@ namespace IxvaNor.Library.Models
                             break;
                         }
 
-                        tuples.Add(result.source, datesInDay);
+                        tuples.Add(result.source, datesInSlot);
                     }
 
                     if (ok)
@@ -474,14 +474,14 @@ namespace IxvaNor.Library.Models
 
                 foreach (var result in fetchingResults)
                 {
-                    var datesInDay = new List<double>();
+                    var datesInSlot = new List<double>();
                     bool found = false;
 
                     foreach (var date in result.result.Dates)
                     {
                         if (date >= t && date < d.AddDays(1 / divider).ToOADate())
                         {
-                            datesInDay.Add(date);
+                            datesInSlot.Add(date);
                             found = true;
                         }
                     }
@@ -492,7 +492,7 @@ namespace IxvaNor.Library.Models
                         break;
                     }
 
-                    tuples.Add(result.source, datesInDay);
+                    tuples.Add(result.source, datesInSlot);
                 }
 
                 if (ok)

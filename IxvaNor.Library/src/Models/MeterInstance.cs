@@ -67,8 +67,8 @@ namespace IxvaNor.Library.Models
                 }
                 // German needs a masculine adjective ending before "Durchschnitt", for example
                 // "Stündliche" becomes "Stündlicher Durchschnitt".
-                var isE = isEnglish ? "" : "r";
-                return $"{aggLevelString}{isE} {averageString} {timeString}";
+                var adjectiveEnding = isEnglish ? "" : "r";
+                return $"{aggLevelString}{adjectiveEnding} {averageString} {timeString}";
             }else
             {
                 var valuesString = isEnglish ? "values" : "Werte";

@@ -27,10 +27,10 @@ namespace IxvaNor.Library.Models
             // Average throws on an empty array, so an empty input skips it and yields an empty result.
             var mean = values.Length > 0 ? values.Average() : 0;
 
-            var standardDeviation = values.Select(x => Math.Pow(x - mean, 2)).Sum();
+            var sumOfSquaredDeviations = values.Select(x => Math.Pow(x - mean, 2)).Sum();
             // Population standard deviation, dividing by N. For 2, 4, 4, 4, 5, 5, 7, 9: mean 5,
             // sum of squares 32, stdDev 2.
-            var stdDev = Math.Sqrt(standardDeviation / values.Length);
+            var stdDev = Math.Sqrt(sumOfSquaredDeviations / values.Length);
 
             List<double> validValues = new List<double>();
             List<double> validDates = new List<double>();

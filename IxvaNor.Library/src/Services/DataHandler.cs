@@ -440,7 +440,7 @@ namespace IxvaNor.Library.Services
         public static async Task<FetchingResult> FetchDkData(string sName, DateTime fromDate, DateTime toDate, IWebsocketSender? websocketSender, CancellationToken token)
         {
             var stopwatch = Stopwatch.StartNew();
-            var token1 = Guid.NewGuid();
+            var logId = Guid.NewGuid();
 
             List<clsValueDate> dkValues = [];
 
@@ -452,7 +452,7 @@ namespace IxvaNor.Library.Services
                 }, token);
             }
 
-            LogStopwatchTime(token1, $"Fetching data", stopwatch, true);
+            LogStopwatchTime(logId, $"Fetching data", stopwatch, true);
 
             var dateArray = GetDateTimeArray(dkValues);
             var valueArray = GetValueArray(dkValues);
@@ -465,7 +465,7 @@ namespace IxvaNor.Library.Services
         public static async Task<DataKonfigFetchingResult> FetchAndPrepareDkData(clsDataKonfig dk, DateTime fromDate, DateTime toDate, IWebsocketSender? websocketSender, IMessenger messenger, CancellationToken token, bool splitIntoSmallerCalls = true)
         {
             var stopwatch = Stopwatch.StartNew();
-            var token1 = Guid.NewGuid();
+            var logId = Guid.NewGuid();
 
             List<clsValueDate> dkValues = [];
 
@@ -486,7 +486,7 @@ namespace IxvaNor.Library.Services
                 }, token);
             }
 
-            LogStopwatchTime(token1, $"Fetching data", stopwatch, true);
+            LogStopwatchTime(logId, $"Fetching data", stopwatch, true);
 
             var dateArray = GetDateTimeArray(dkValues);
             var valueArray = GetValueArray(dkValues);
@@ -501,18 +501,15 @@ namespace IxvaNor.Library.Services
                 // at the last change.
                 if (dk.onlyOnChange == 1)
                 {
-                    double[] temp1 = valueArray;
-                    valueArray = [.. temp1, temp1[^1]];
+                    valueArray = [.. valueArray, valueArray[^1]];
 
                     if (toDate > DateTime.Now)
                     {
-                        double[] temp2 = OADates;
-                        OADates = [.. temp2, DateTime.Now.ToOADate()];
+                        OADates = [.. OADates, DateTime.Now.ToOADate()];
                     }
                     else
                     {
-                        double[] temp2 = OADates;
-                        OADates = [.. temp2, toDate.ToOADate()];
+                        OADates = [.. OADates, toDate.ToOADate()];
                     }
                 }
             }
@@ -770,15 +767,13 @@ namespace IxvaNor.Library.Services
             // matches, FirstOrDefault on the dictionary gives a default pair, so the result is
             // null.
             var sName = startSearchString + profileName + "_GlobalConfig";
-            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
-            return configKonfig;
+            return cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
         }
 
         public static clsDataKonfig? GetDashboardConfigDKFromCache(clsCacheBase cache, string dashboardIdentifier, string startSearchString = "xVV_")
         {
             var sName = startSearchString + "Dashboard_" + dashboardIdentifier;
-            var configKonfig = cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
-            return configKonfig;
+            return cache.NewDKCacheDictionary.FirstOrDefault(x => x.Value.valuetyp == clsDataKonfig.DataKonfigTyp._String && x.Value.sName == sName).Value;
         }
 
         [GeneratedRegex("[^0-9]+")]

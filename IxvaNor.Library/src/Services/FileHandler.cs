@@ -13,20 +13,17 @@ public static class FileHandler
 {
 	public static string SaveToJson(List<DiagramData> data)
 	{
-		string json = JsonConvert.SerializeObject(data, Formatting.None);
-		return json;
+		return JsonConvert.SerializeObject(data, Formatting.None);
 	}
 
 	public static string SaveToJson(ObservableCollection<ConfigurationContainer> data)
 	{
-		string json = JsonConvert.SerializeObject(data, Formatting.None);
-		return json;
+		return JsonConvert.SerializeObject(data, Formatting.None);
 	}
 
 	public static string SaveToJson(DiagramData data)
 	{
-		string json = JsonConvert.SerializeObject(data, Formatting.None);
-		return json;
+		return JsonConvert.SerializeObject(data, Formatting.None);
 	}
 
 	public static List<DiagramData> LoadDiagramDataFromJson(string json)

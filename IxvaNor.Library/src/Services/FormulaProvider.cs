@@ -191,7 +191,6 @@ public partial class FormulaProvider : ObservableObject
 		}
 		// A template is returned even when the check fails; the result is kept in HasError.
 		bool hasError = TestFormula(bracketless, variables);
-		FormulaTemplate template = new(formula, bracketless, variables, DateTime.Now, hasError);
-		return template;
+		return new FormulaTemplate(formula, bracketless, variables, DateTime.Now, hasError);
 	}
 }

@@ -62,10 +62,10 @@ namespace IxvaNor.Library.Services {
             var zipped = values.Zip(datesTime, (val, time) => new { Value = val, Time = time });
 
             // X- dictionary: weekNumber/month/hour/day of year -> list of values
-            var weeklyData = new Dictionary<int, List<double>>();
+            var valuesBySlot = new Dictionary<int, List<double>>();
 
             foreach (var item in zipped) {
-                int o = item.Time switch {
+                int slotKey = item.Time switch {
                     DateTime date when aggregationLevel == AggregationLevel.Monthly => date.Month,
                     DateTime date when aggregationLevel == AggregationLevel.Weekly => System.Globalization.ISOWeek.GetWeekOfYear(date),
                     DateTime date when aggregationLevel == AggregationLevel.Daily => date.DayOfYear,
@@ -73,10 +73,10 @@ namespace IxvaNor.Library.Services {
                     DateTime date => throw new NotImplementedException(),
                 };
 
-                if (!weeklyData.ContainsKey(o))
-                    weeklyData[o] = new List<double>();
+                if (!valuesBySlot.ContainsKey(slotKey))
+                    valuesBySlot[slotKey] = new List<double>();
 
-                weeklyData[o].Add(item.Value);
+                valuesBySlot[slotKey].Add(item.Value);
             }
 
             // The upper bounds cover a leap year: 366 days and 366 * 24 = 8784 hours. ISO week
@@ -94,7 +94,7 @@ namespace IxvaNor.Library.Services {
 
             // X- calculate averages for all number available
             for (int i = 1; i <= maxN; i++) {
-                if (weeklyData.TryGetValue(i, out var valuesInN)) {
+                if (valuesBySlot.TryGetValue(i, out var valuesInN)) {
                     averages[i - 1] = valuesInN.Average();
                 }
                 else {
@@ -106,8 +106,7 @@ namespace IxvaNor.Library.Services {
 
             // The result carries no dates. The index in the averages array alone stands for the
             // time slot.
-            var result = new FetchingResult(averages, Array.Empty<double>(), true);
-            return result;
+            return new FetchingResult(averages, Array.Empty<double>(), true);
         }
 
         /// <summary>
@@ -124,7 +123,7 @@ namespace IxvaNor.Library.Services {
             var zipped = values.Zip(datesTime, (val, time) => new { Value = val, Time = time });
 
             // X- dictionary: day of month -> list of values
-            var monthDailyData = new Dictionary<int, List<double>>();
+            var valuesBySlot = new Dictionary<int, List<double>>();
 
             // Only Daily and Hourly are accepted. Daily keys are days of month 1 to 31, stored at
             // index day - 1. Hourly keys are hours 0 to 23, stored at the same index.
@@ -135,16 +134,16 @@ namespace IxvaNor.Library.Services {
             };
 
             foreach (var item in zipped) {
-                var o = aggregationLevel switch {
+                var slotKey = aggregationLevel switch {
                     AggregationLevel.Daily => item.Time.Day,
                     AggregationLevel.Hourly => item.Time.Hour,
                     _ => throw new NotImplementedException()
                 };
 
-                if (!monthDailyData.ContainsKey(o))
-                    monthDailyData[o] = new List<double>();
+                if (!valuesBySlot.ContainsKey(slotKey))
+                    valuesBySlot[slotKey] = new List<double>();
 
-                monthDailyData[o].Add(item.Value);
+                valuesBySlot[slotKey].Add(item.Value);
             }
 
             // X- Initialize the averages array
@@ -155,7 +154,7 @@ namespace IxvaNor.Library.Services {
                 // Daily keys start at 1 and hourly keys start at 0, so only the daily case is
                 // shifted.
                 var comparisonValue = aggregationLevel == AggregationLevel.Daily ? i + 1 : i;
-                if (monthDailyData.TryGetValue(comparisonValue, out var valuesInMonth)) {
+                if (valuesBySlot.TryGetValue(comparisonValue, out var valuesInMonth)) {
                     averages[i] = valuesInMonth.Average();
                 }
                 else {
@@ -163,8 +162,7 @@ namespace IxvaNor.Library.Services {
                 }
             }
 
-            var result = new FetchingResult(averages, Array.Empty<double>(), true);
-            return result;
+            return new FetchingResult(averages, Array.Empty<double>(), true);
         }
 
         /// <summary>
@@ -211,8 +209,7 @@ namespace IxvaNor.Library.Services {
                 }
             }
 
-            var result = new FetchingResult(averages, Array.Empty<double>(), true);
-            return result;
+            return new FetchingResult(averages, Array.Empty<double>(), true);
         }
 
         private static bool DayOfTheWeekMatchesAggregation(AggregationWeekdays aggregationWeekdays, DayOfWeek dayOfWeek) {

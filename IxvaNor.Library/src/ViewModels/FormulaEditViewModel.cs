@@ -99,8 +99,8 @@ public partial class FormulaEditViewModel : ViewModelBase
         if (VariableSources == null || newValue == null) return;
 
         VariableSources.Clear();
-        foreach (var formula in newValue.Variables)
-            VariableSources.Add(Tuple.Create(formula, ""));
+        foreach (var variable in newValue.Variables)
+            VariableSources.Add(Tuple.Create(variable, ""));
     }
 
     [RelayCommand]

@@ -40,9 +40,8 @@ public class WebsocketHandler : clsWebsocketHandlerBase
         _ApplicationMessenger ??= new WeakReferenceMessenger();
 
         var wsSender = new WebsocketSender(cache, _Socket, _ApplicationMessenger ?? throw new ArgumentException("Messenger was null"));
-        IWebsocketSender sender = wsSender;
         Sender = wsSender;
-        return sender;
+        return wsSender;
     }
 
     protected override void OnInitRequestDone(object sender, clsWebsocketRequestArgs e)

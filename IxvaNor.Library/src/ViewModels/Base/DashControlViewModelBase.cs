@@ -152,9 +152,9 @@ namespace IxvaNor.Library.ViewModels.Base
                 // built on cached configs and not on the saved copies.
                 data.DashboardElements.ForEach(x => x.DataKonfigs = GetRealDKReferencesFromData(x.DataKonfigs));
 
-                var dds = data.DashboardElements.Select(x => _DashboardElementFactory.InitializeDashboardElement(NotificationService, Websocket, Messenger, x, ReadOnly)).ToList();
+                var createdElements = data.DashboardElements.Select(x => _DashboardElementFactory.InitializeDashboardElement(NotificationService, Websocket, Messenger, x, ReadOnly)).ToList();
 
-                foreach (var e in dds)
+                foreach (var e in createdElements)
                 {
                     // Factory results that are not IDashboardElement are skipped, which also drops
                     // nulls, so the later null filter removes nothing that got through here.
@@ -170,8 +170,8 @@ namespace IxvaNor.Library.ViewModels.Base
             // Loaded dashboards always open in view mode, which also fires IsEditModeChanged.
             IsEditMode = false;
 
-            foreach (IDashboardElement dk in dashboardElements.Where(x => x == null).ToList())
-                dashboardElements.Remove(dk);
+            foreach (IDashboardElement element in dashboardElements.Where(x => x == null).ToList())
+                dashboardElements.Remove(element);
 
             // The collection is replaced as a whole, not filled in place, so bindings get one
             // property change instead of one per element.
@@ -380,9 +380,7 @@ namespace IxvaNor.Library.ViewModels.Base
 
         public static ScottPlot.Plottables.SignalXY AddSignalXY(Plot plot, double[] dates, double[] values, Color? color = null)
         {
-            var plt = plot.Add.SignalXY(dates, values, color);
-
-            return plt;
+            return plot.Add.SignalXY(dates, values, color);
         }
 
         public static ScottPlot.Plottables.Annotation AddAnnotationToPlot(Plot plot, string text = "Empty")

@@ -834,9 +834,9 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
                 return ticks.ToArray();
             case AggregationLevel.Monthly:
                 var monthNames = DateTimeFormatInfo.CurrentInfo.MonthNames;
-                foreach (string mom in monthNames)
+                foreach (string monthName in monthNames)
                 {
-                    ticks.Add(new(start, mom));
+                    ticks.Add(new(start, monthName));
                     start++;
                 }
                 

@@ -92,8 +92,8 @@ namespace IxvaNor.Library.ViewModels.Base
                 {
                     // Selecting a series hides the markers of every signal plot first, so no marker
                     // from an earlier selection stays on screen.
-                    foreach (var dk in SignalPlots)
-                        dk.Marker.IsVisible = false;
+                    foreach (var signalContainer in SignalPlots)
+                        signalContainer.Marker.IsVisible = false;
 
                     plot.LineStyle.Width = 2;
                 }

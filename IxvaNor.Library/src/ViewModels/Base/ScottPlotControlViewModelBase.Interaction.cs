@@ -52,15 +52,15 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
 
         // Hidden zero-size bar with a striped hatch; the container uses it in addition to the real
         // bar series.
-        var fakeLine = PlotControl.Plot.Add.Bar(firstDate, firstValue, 0);
-        fakeLine.Color = color;
-        fakeLine.IsVisible = false;
+        var highlightBarPlot = PlotControl.Plot.Add.Bar(firstDate, firstValue, 0);
+        highlightBarPlot.Color = color;
+        highlightBarPlot.IsVisible = false;
 
-        var firstLine = fakeLine.Bars.FirstOrDefault();
-        if (firstLine != null)
+        var firstBar = highlightBarPlot.Bars.FirstOrDefault();
+        if (firstBar != null)
         {
-            firstLine.FillHatch = new ScottPlot.Hatches.Striped(ScottPlot.Hatches.StripeDirection.DiagonalDown);
-            firstLine.LineWidth = 1;
+            firstBar.FillHatch = new ScottPlot.Hatches.Striped(ScottPlot.Hatches.StripeDirection.DiagonalDown);
+            firstBar.LineWidth = 1;
         }
 
         // The bar width is the smallest gap between neighbouring dates, so bars never overlap.
@@ -87,13 +87,13 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         // as an OADate that is one hour.
         if (minDiff >= double.MaxValue) minDiff = 1 / 24d;
 
-        foreach (var line in bar.Bars)
+        foreach (var singleBar in bar.Bars)
         {
-            line.Size = minDiff;
-            line.LineWidth = 0;
+            singleBar.Size = minDiff;
+            singleBar.LineWidth = 0;
         }
 
-        var barContainer = new BarPlotContainer(bar, fakeLine, ColorProvider.ConvertDrawingToScottPlot(param.Color), param.Visibility, param.Linear, unit, description);
+        var barContainer = new BarPlotContainer(bar, highlightBarPlot, ColorProvider.ConvertDrawingToScottPlot(param.Color), param.Visibility, param.Linear, unit, description);
         if (string.IsNullOrWhiteSpace(barContainer.Bez)) barContainer.Bez = name;
 
         // Add event handlers
@@ -309,14 +309,14 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
     {
         Bar nearestBar = null;
         // Holds the mouse X position, not a distance; each bar's Position is compared with it.
-        double nearestDistance = mouseLocation.X;
+        double mouseX = mouseLocation.X;
 
         foreach (var bar in barPlot.Bars)
         {
             if (nearestBar == null)
                 nearestBar = bar;
 
-            if (Math.Abs(nearestDistance - nearestBar.Position) > Math.Abs(nearestDistance - bar.Position))
+            if (Math.Abs(mouseX - nearestBar.Position) > Math.Abs(mouseX - bar.Position))
                 nearestBar = bar;
         }
 
@@ -517,16 +517,16 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         int all = 0;
         int invisible = 0;
 
-        foreach (var xs in adjustedPlots)
+        foreach (var adjusted in adjustedPlots)
         {
-            if (xs.container.Plottable is not IHasLegendText legend)
+            if (adjusted.container.Plottable is not IHasLegendText legend)
                 continue;
 
             all++;
 
-            if (!xs.container.IsVisible)
+            if (!adjusted.container.IsVisible)
             {
-                StackedLinePlots.Add(xs.container);
+                StackedLinePlots.Add(adjusted.container);
                 invisible++;
                 continue;
             }
@@ -535,11 +535,11 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             // visible one is added on top of the last visible container's Ys.
             if (all - invisible == 1)
             {
-                StackedLinePlots.Add(CreateStackedLineContainer(legend.LegendText, xs.container.Bez, xs.container.Unit, [.. xs.yNew], xDates));
+                StackedLinePlots.Add(CreateStackedLineContainer(legend.LegendText, adjusted.container.Bez, adjusted.container.Unit, [.. adjusted.yNew], xDates));
                 continue;
             }
 
-            var currentValues = xs.yNew;
+            var currentValues = adjusted.yNew;
 
             // Hidden containers keep their original data and are skipped here, so a hidden series
             // adds nothing to the stack.
@@ -548,7 +548,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
 
             double[] result = [.. Enumerable.Range(0, currentValues.Count).Select(x => currentValues[x] + valuesToAdd[x])];
 
-            var res = CreateStackedLineContainer(legend.LegendText, xs.container.Bez, xs.container.Unit, [.. result], xDates);
+            var res = CreateStackedLineContainer(legend.LegendText, adjusted.container.Bez, adjusted.container.Unit, [.. result], xDates);
             // The stacked sum is plotted, while SourceYs keeps the series' own values.
             res.SourceYs = [.. currentValues];
             StackedLinePlots.Add(res);

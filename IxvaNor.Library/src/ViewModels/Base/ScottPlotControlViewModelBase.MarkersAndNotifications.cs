@@ -79,7 +79,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         PlotControl.Menu.AddSeparator();
         PlotControl.Menu.Add(LanguageProvider.VVsnapTop, (plotControl) =>
         {
-            double? maxXValue = null;
+            double? maxYValue = null;
             List<IPlotContainer> allPlots = [];
 
             allPlots.AddRange(SignalPlots);
@@ -95,22 +95,22 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
                 foreach (IPlotContainer plot in allPlots)
                 {
                     if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null && plot.Ys.Length > 0)
-                        maxXValue = plot.Ys.Max();
+                        maxYValue = plot.Ys.Max();
                 }
             }
             else
             {
                 foreach (double[] values in allPlots.Where(x => x.Ys is not null && x.Ys.Length > 0).Select(x => x.Ys))
                 {
-                    if (maxXValue is null || maxXValue < values.Max())
-                        maxXValue = values.Max();
+                    if (maxYValue is null || maxYValue < values.Max())
+                        maxYValue = values.Max();
                 }
             }
 
             // If no plot has data, the line keeps its current Y, but its text is still rewritten
             // and the plot refreshed.
-            if (maxXValue is not null)
-                line.Y = maxXValue.Value;
+            if (maxYValue is not null)
+                line.Y = maxYValue.Value;
 
             line.Text = $"{line.Y:0.00}";
 
@@ -153,7 +153,7 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         });
         PlotControl.Menu.Add(LanguageProvider.VVsnapBot, (plotControl) =>
         {
-            double? minXValue = null;
+            double? minYValue = null;
             List<IPlotContainer> allPlots = [];
 
             allPlots.AddRange(SignalPlots);
@@ -166,24 +166,24 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
                 foreach (IPlotContainer plot in allPlots)
                 {
                     if (plot is IHasLegendText hasLegendText && hasLegendText.LegendText == HighlightedDKString && plot.Ys is not null && plot.Ys.Length > 0)
-                        minXValue = plot.Ys.Min();
+                        minYValue = plot.Ys.Min();
                 }
             }
             else
             {
                 foreach (double[] values in allPlots.Where(x => x.Ys is not null && x.Ys.Length > 0).Select(x => x.Ys))
                 {
-                    if (minXValue is null || minXValue > values.Min())
-                        minXValue = values.Min();
+                    if (minYValue is null || minYValue > values.Min())
+                        minYValue = values.Min();
                 }
             }
 
             // With no data the snap to the bottom changes nothing, not even the label.
-            if (minXValue is null)
+            if (minYValue is null)
                 return;
 
-            if (minXValue is not null)
-                line.Y = minXValue.Value;
+            if (minYValue is not null)
+                line.Y = minYValue.Value;
 
             line.Text = $"{line.Y:0.00}";
 
@@ -254,10 +254,10 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
         // The regression line is drawn from the first to the last X of the data used, so it spans
         // exactly the data range. With xs = [1, 2, 3] and the fit y = 2x, it runs from (1, 2) to
         // (3, 6).
-        double yStart = xValues.FirstOrDefault();
-        double yEnd = xValues.LastOrDefault();
-        Coordinates start = new(yStart, linearRegression.GetValue(yStart));
-        Coordinates end = new(yEnd, linearRegression.GetValue(yEnd));
+        double xStart = xValues.FirstOrDefault();
+        double xEnd = xValues.LastOrDefault();
+        Coordinates start = new(xStart, linearRegression.GetValue(xStart));
+        Coordinates end = new(xEnd, linearRegression.GetValue(xEnd));
         var linePlot = PlotControl.Plot.Add.Line(start, end);
         linePlot.Color = ColorProvider.ConvertDrawingToScottPlot(plotContainer.Color);
         linePlot.MarkerSize = 0;
@@ -454,9 +454,9 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
 
             barPlotContainer.HighlightedBar.IsVisible = true;
 
-            var bar2 = barPlotContainer.HighlightedBar.Bars.FirstOrDefault();
+            var highlightBar = barPlotContainer.HighlightedBar.Bars.FirstOrDefault();
 
-            if (bar2 is null)
+            if (highlightBar is null)
             {
                 continue;
             }
@@ -464,9 +464,9 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
             // The overlay is brought to the front so it draws over the original bar it copies.
             PlotControl.Plot.MoveToFront(barPlotContainer.HighlightedBar);
 
-            bar2.Position = bar.Position;
-            bar2.Value = bar.Value;
-            bar2.Size = bar.Size;
+            highlightBar.Position = bar.Position;
+            highlightBar.Value = bar.Value;
+            highlightBar.Size = bar.Size;
         }
 
         HighlightedPoint.IsVisible = true;

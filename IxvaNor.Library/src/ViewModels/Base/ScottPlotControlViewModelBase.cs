@@ -339,13 +339,13 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
     /// </summary>
     protected void Container_CustomColorChanged(object sender, ContainerColorChangedEventArgs e)
     {
-        if (e.Plottable is not IHasLegendText horizontalSpan) return;
+        if (e.Plottable is not IHasLegendText legendItem) return;
 
-        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[horizontalSpan.LegendText];
+        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[legendItem.LegendText];
 
         // The entry is a value tuple, so the whole tuple is written back with only the colour
         // changed. The other two fields keep their current values.
-        SignalVisuals[horizontalSpan.LegendText] = (ColorProvider.ConvertScottPlotToDrawing(e.NewColor), currentVisual.isVisible, currentVisual.hasLR);
+        SignalVisuals[legendItem.LegendText] = (ColorProvider.ConvertScottPlotToDrawing(e.NewColor), currentVisual.isVisible, currentVisual.hasLR);
         
         RefreshPlot(true);
     }
@@ -357,11 +357,11 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
     {
         IPlottable plottable = e.Plottable;
 
-        if (plottable is not IHasLegendText horizontalSpan) return;
+        if (plottable is not IHasLegendText legendItem) return;
 
-        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[horizontalSpan.LegendText];
+        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[legendItem.LegendText];
 
-        SignalVisuals[horizontalSpan.LegendText] = (currentVisual.color, e.Value, currentVisual.hasLR);
+        SignalVisuals[legendItem.LegendText] = (currentVisual.color, e.Value, currentVisual.hasLR);
 
         // Stacked line charts are regenerated before the refresh, without a notification, instead
         // of only being redrawn. The other chart types are only refreshed.
@@ -377,11 +377,11 @@ public abstract partial class ScottPlotControlViewModelBase : ViewModelBase, IAn
     /// </summary>
     protected void Container_HasLinearRegressionChanged(object sender, ContainerBoolChangedEventArgs e)
     {
-        if (e.Plottable is not IHasLegendText horizontalSpan) return;
+        if (e.Plottable is not IHasLegendText legendItem) return;
 
-        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[horizontalSpan.LegendText];
+        (Color color, bool isVisible, bool hasLR) currentVisual = SignalVisuals[legendItem.LegendText];
 
-        SignalVisuals[horizontalSpan.LegendText] = (currentVisual.color, currentVisual.isVisible, e.Value);
+        SignalVisuals[legendItem.LegendText] = (currentVisual.color, currentVisual.isVisible, e.Value);
     }
 
     /// <summary>
