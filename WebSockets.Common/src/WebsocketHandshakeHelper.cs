@@ -117,8 +117,7 @@ namespace WebSockets.Common
 		private static string GetValue(string header, string regexPattern)
 		{
 			var regex = new Regex(regexPattern);
-			var x=regex.Match(header).Groups[1].Value.Trim();
-			return x;
+			return regex.Match(header).Groups[1].Value.Trim();
 		}
 
 	}

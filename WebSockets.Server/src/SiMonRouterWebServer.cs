@@ -139,9 +139,9 @@ namespace WebSockets.Server
 
         private static Boolean DoesNetworkHaveHost(String network)
         {
-            var NetworkHasHost = SimonRouterOpenConnections.OpenConnections.Where(item => item.Network == network && item.IsHost == true).Count();
+            var hostCount = SimonRouterOpenConnections.OpenConnections.Where(item => item.Network == network && item.IsHost == true).Count();
 
-            return NetworkHasHost != 0;
+            return hostCount != 0;
         }
 
         public override void Refuse()
@@ -286,14 +286,14 @@ namespace WebSockets.Server
 
         private static void HandleClient(SiMonRouterWebsocketServiceMessageHandlerData inputData, List<SiMonRouterWebSocketService> clientsOnNetwork)
         {
-            var hosts = clientsOnNetwork.FirstOrDefault(item => item.IsHost);
-            if (hosts == null) return;
+            var host = clientsOnNetwork.FirstOrDefault(item => item.IsHost);
+            if (host == null) return;
 
             // a host on another network may only be reached if it allows the sender's network
-            if (inputData.TargetNetwork != inputData.MyWebSocketService.Network && !inputData.MyWebSocketService.SiMonAllowsNetwork(inputData.MyWebSocketService.Network, hosts))
+            if (inputData.TargetNetwork != inputData.MyWebSocketService.Network && !inputData.MyWebSocketService.SiMonAllowsNetwork(inputData.MyWebSocketService.Network, host))
                 return;
 
-            SendMessage(inputData, hosts);
+            SendMessage(inputData, host);
 
         }
 
@@ -333,18 +333,18 @@ namespace WebSockets.Server
 
 
 
-            IOrderedEnumerable<WebSockets.Server.SiMonRouterWebSocketService> NetsToSearch;
+            IOrderedEnumerable<WebSockets.Server.SiMonRouterWebSocketService> connectionsToList;
 
             if (String.IsNullOrEmpty(singleNetwork))
             {
-             NetsToSearch=  SimonRouterOpenConnections
+             connectionsToList=  SimonRouterOpenConnections
               .OpenConnections
               .OrderBy(x => x.Network)
               .ThenByDescending(y => y.IsHost);
             }
             else
             {
-             NetsToSearch =   SimonRouterOpenConnections
+             connectionsToList =   SimonRouterOpenConnections
                    .OpenConnections.Where(x => x.Network == singleNetwork)
                    .OrderBy(x => x.Network)
                    .ThenByDescending(y => y.IsHost);
@@ -352,7 +352,7 @@ namespace WebSockets.Server
 
             var sb = new StringBuilder();
 
-            foreach (var item in NetsToSearch)
+            foreach (var item in connectionsToList)
             {                
                 sb.AppendLine(item.GetInformationString());
             }
@@ -388,13 +388,13 @@ namespace WebSockets.Server
 
             if (input.MyWebSocketService.Network != "xNet")
             {
-                var net = SimonRouterOpenConnections.OpenConnections.FirstOrDefault(x => x.Network == "xNet" && x.IsHost);
-                if (net != null) {
+                var xNetHost = SimonRouterOpenConnections.OpenConnections.FirstOrDefault(x => x.Network == "xNet" && x.IsHost);
+                if (xNetHost != null) {
                     var notif_outputjson = new JObject();
                     notif_outputjson.Add("m", "RealTimeDK");
                     notif_outputjson.Add("d", input.MyWebSocketService.Network + ".Alive|1");
 
-                    net.Send(notif_outputjson.ToString(), false);
+                    xNetHost.Send(notif_outputjson.ToString(), false);
                 }
             }
 
@@ -409,14 +409,14 @@ namespace WebSockets.Server
 
         private static bool Handle_HostPunchThroughInformation(SiMonRouterWebsocketServiceMessageHandlerData input)
         {
-            var t = SimonRouterOpenConnections.OpenConnections.FirstOrDefault(x => x.Network == input.MyWebSocketService.Network && x.IsHost);
+            var host = SimonRouterOpenConnections.OpenConnections.FirstOrDefault(x => x.Network == input.MyWebSocketService.Network && x.IsHost);
             var outputjson = new JObject();
             outputjson.Add("m", "hostpunchthroughinformation");
             outputjson.Add("v", "False");
 
-            if (t != null)
+            if (host != null)
             {
-                if (t.PartnerPunchthroughEnabled)
+                if (host.PartnerPunchthroughEnabled)
                 {
                     outputjson["v"] = "True";
                 }
@@ -453,12 +453,12 @@ namespace WebSockets.Server
 
                             orgJson["v"] = WebSockets.Common.Punchthrough.clsPunchThroughHelper.Serialize<WebSockets.Common.Punchthrough.clsPunchThroughHelper>(tp);
 
-                            var host = SimonRouterOpenConnections
+                            var clientsOnNetwork = SimonRouterOpenConnections
                                 .OpenConnections
                                 .Where(item => item.Network == input.MyWebSocketService.Network && !ReferenceEquals(item, input.MyWebSocketService) && item.Subscriptions.Count > 0) // we dont want to send to ourselves
                                 .ToList();
 
-                            var recv = host.FirstOrDefault(item => item.IsHost);
+                            var recv = clientsOnNetwork.FirstOrDefault(item => item.IsHost);
 
                             if (recv != null)
                             {
@@ -476,12 +476,12 @@ namespace WebSockets.Server
                             break;
 
                         case 3:
-                            var host2 = SimonRouterOpenConnections
+                            var clientsOnNetworkAtStep3 = SimonRouterOpenConnections
                              .OpenConnections
                              .Where(item => item.Network == input.MyWebSocketService.Network && !ReferenceEquals(item, input.MyWebSocketService) && item.Subscriptions.Count > 0) // we dont want to send to ourselves
                              .ToList();
 
-                            var recv2 = host2.FirstOrDefault(x => x.ClientId == tp.ClientID);
+                            var recv2 = clientsOnNetworkAtStep3.FirstOrDefault(x => x.ClientId == tp.ClientID);
 
                             if (recv2 != null)
                             {

@@ -303,8 +303,7 @@ public class DataKonfigNameService : IDataKonfigNameService
 
         // Comparison is case-insensitive through a linear LINQ Contains, not the set's own ordinal
         // lookup. For example, "@SYSTEMMESSAGE" is still withheld at levels 0, 1, 4 and 5.
-        var contains = disallowedSnames.Contains(dksname, StringComparer.OrdinalIgnoreCase);
-        return !contains;
+        return !disallowedSnames.Contains(dksname, StringComparer.OrdinalIgnoreCase);
     }
 
     /// <summary>

@@ -105,7 +105,7 @@ public class DataKonfigVisibilityService : IDataKonfigVisibilityService
 
     private static HashSet<string> InitSafeSystemDKs()
     {
-        var result = new HashSet<string>()
+        return new HashSet<string>()
         {
             "@DateTime",
             "@Jahr",
@@ -125,8 +125,6 @@ public class DataKonfigVisibilityService : IDataKonfigVisibilityService
             "@OnStartUp+60",
             "@OnStartUp+300",
         };
-
-        return result;
     }
 
     /// <summary>
@@ -135,7 +133,7 @@ public class DataKonfigVisibilityService : IDataKonfigVisibilityService
     /// </summary>
     private static HashSet<string> InitUnsafeSystemDKs()
     {
-        var result = new HashSet<string>()
+        return new HashSet<string>()
         {
             "Push",
             "FehlerFormel",
@@ -150,7 +148,5 @@ public class DataKonfigVisibilityService : IDataKonfigVisibilityService
             "xNetPushHostLogs",
             "xNetMacroEditorPages",
         };
-
-        return result;
     }
 }

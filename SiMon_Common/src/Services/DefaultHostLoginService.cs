@@ -21,10 +21,8 @@ public class DefaultHostLoginService : SiMon_Common.Interfaces.Services.IHostLog
         // Seconds are converted to milliseconds for the helper, e.g. the default 10 becomes 10000;
         // very large values overflow int.
         int waitingTimeInMilliSeconds = waitingTimeInSeconds * 1000;
-        GalreRio.IHostLogin loginhelper = new GalreRio.clsHostLogin(_RouterURL, _RouterPort,
+        return new GalreRio.clsHostLogin(_RouterURL, _RouterPort,
             _HostPort, sendNotifications, waitingTimeInMilliSeconds, "SiMonHostLogin");
-
-        return loginhelper;
     }
 
     public GalreRio.IHostLogin GetLogin(int routerPort, string routerUrl = "router.hostgateway.example", bool sendNotifications = true, int waitingTimeInSeconds = 10)

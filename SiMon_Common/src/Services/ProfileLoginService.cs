@@ -88,14 +88,12 @@ namespace SiMon_Common.Services
                 var tempProfile = CreateProfileFromExtendedMatch(profileString);
                 // Matching relies on clsUserProfile.Equals against a throwaway profile; a port in
                 // the string is parsed but not passed into that profile.
-                var storedProfile = allProfiles.Find(profile => profile.Equals(tempProfile));
-                return storedProfile;
+                return allProfiles.Find(profile => profile.Equals(tempProfile));
             }
             if (_ProfileStringService.IsSimpleMatch(profileString)) {
                 // Comparison is the default ordinal, case-sensitive string equality on the display
                 // name.
-                var storedProfile = allProfiles.Find(profile => profile.DisplayName.Equals(profileString));
-                return storedProfile;
+                return allProfiles.Find(profile => profile.DisplayName.Equals(profileString));
             }
             return null;
         }
@@ -113,8 +111,7 @@ namespace SiMon_Common.Services
             string hostname = result.HostIdentifier;
             UserProfileType type = result.ProfileType;
 
-            var profile = clsUserProfile.CreateUser(username, hostname, type == UserProfileType.Group, "", "No group", true);
-            return profile;
+            return clsUserProfile.CreateUser(username, hostname, type == UserProfileType.Group, "", "No group", true);
         }
 
         /// <summary>

@@ -54,11 +54,10 @@ namespace SiMon_Common.Services
             if (groups.TryGetValue("profiletype", out var matchedProfileTypeString) && matchedProfileTypeString?.Value is string profileTypeString) {
                 // Only "1" means Group; the regex limits the value to 0 or 1, and everything else
                 // maps to User.
-                UserProfileType type = profileTypeString switch {
+                profiletype = profileTypeString switch {
                     "1" => UserProfileType.Group,
                     _ => UserProfileType.User
                 };
-                profiletype = type;
             }
             if (groups.TryGetValue("port", out var matchedPort) && matchedPort?.Value is string portValue && int.TryParse(portValue, out int matchedPortValue)) {
                 port = matchedPortValue;

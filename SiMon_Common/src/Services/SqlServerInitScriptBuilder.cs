@@ -17,10 +17,10 @@ namespace SiMon_Common.Services {
 
     public class SqlServerInitScriptBuilder
     {
-        private const string _MasterTable = "master";
-        private const string _ConfigTable = "simonc";
-        private const string _HistoryTable = "simonh";
-        private const string _DataTable = "simond";
+        private const string _MasterDatabase = "master";
+        private const string _ConfigDatabase = "simonc";
+        private const string _HistoryDatabase = "simonh";
+        private const string _DataDatabase = "simond";
 
         private readonly StringBuilder _Builder = new StringBuilder();
 
@@ -57,17 +57,17 @@ namespace SiMon_Common.Services {
             
             // Each database is created from master and the script switches back to master
             // afterwards, so every block runs from the same starting database.
-            builder.UseDB(_MasterTable);
+            builder.UseDB(_MasterDatabase);
             builder.CreateSystemUser(username, password);
 
-            builder.CreateDatabase(_ConfigTable);
-            builder.UseDB(_MasterTable);
+            builder.CreateDatabase(_ConfigDatabase);
+            builder.UseDB(_MasterDatabase);
 
-            builder.CreateDatabase(_HistoryTable);
-            builder.UseDB(_MasterTable);
+            builder.CreateDatabase(_HistoryDatabase);
+            builder.UseDB(_MasterDatabase);
 
-            builder.CreateDatabase(_DataTable);
-            builder.UseDB(_MasterTable);
+            builder.CreateDatabase(_DataDatabase);
+            builder.UseDB(_MasterDatabase);
 
             return builder.ToString().AsSuccess();
         }

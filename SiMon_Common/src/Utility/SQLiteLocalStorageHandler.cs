@@ -222,7 +222,6 @@ namespace SiMon_Common.Utility
                 }
             }
 
-            List<clsUserProfileBag> containerProfileBags = profileBags;
             IEnumerable<clsUserProfile>containerProfiles = uniqueProfiles.Select(x => x.Value);
 
             // These are stored profiles that no bag reaches through a mapping. After the step
@@ -238,7 +237,7 @@ namespace SiMon_Common.Utility
                 profilesWithoutBag.Add(profile);
             }
 
-            return new clsUserProfileContainer(containerProfileBags, containerProfiles, profilesWithoutBag);
+            return new clsUserProfileContainer(profileBags, containerProfiles, profilesWithoutBag);
         }
 
         private async Task<List<clsUserProfileBag>> GetProfileBagsAndResolveMappedProfiles()
@@ -278,8 +277,7 @@ namespace SiMon_Common.Utility
             List<clsUserProfileBagMapping> groupMappings = await DBConn.Table<clsUserProfileBagMapping>().Where(mapping => profileBag.ID == mapping.BagID).ToListAsync();
 
             allProfiles ??= await GetStoredProfilesAsync();
-            List<clsUserProfile> profiles = allProfiles;
-            var profileDictionary = profiles.ToDictionary(x => x.ID, x => x);
+            var profileDictionary = allProfiles.ToDictionary(x => x.ID, x => x);
 
             List<clsUserProfile> resultProfiles = new List<clsUserProfile>();
             foreach (int profileID in groupMappings.Select(x => x.ProfileID))

@@ -74,8 +74,7 @@ namespace SiMon_Common.Services.Docker
             if (!daemonIsRunning)
                 return new DaemonOffline();
 
-            List<ContainerInfo> results = await TryFetchContainers();
-            return results;
+            return await TryFetchContainers();
         }
 
         /// <summary>
