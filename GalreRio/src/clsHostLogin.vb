@@ -109,7 +109,7 @@ Public Class clsHostLogin
         Return result
     End Function
 
-    Private Function GetConnection(isRemote As Boolean, hostname As String, Optional hostport As Int32 = 80, Optional options As clsHostLoginOptions = Nothing) As IWebsocket
+    Private Function GetConnection(isRemote As Boolean, hostname As String, Optional hostport As Int32 = DefaultHostPort, Optional options As clsHostLoginOptions = Nothing) As IWebsocket
         Dim forceRouter As Boolean = False
         ' ForceRouter is False when no options are given, and it only reaches the socket on remote
         ' connections.

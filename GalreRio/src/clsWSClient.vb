@@ -176,11 +176,11 @@ Public Class clsWSClient
     Private Sub TextFrameCalc(sender As Object, e As WebSockets.Events.TextFrameEventArgs)
         Try
             RaiseEventTextReceived(sender, e)
-            Dim newfireJSONObj = JObject.Parse(e.Text)
-            If newfireJSONObj IsNot Nothing Then
-                RaiseEventJObjectReceived(sender, newfireJSONObj)
+            Dim receivedJObject = JObject.Parse(e.Text)
+            If receivedJObject IsNot Nothing Then
+                RaiseEventJObjectReceived(sender, receivedJObject)
                 Dim msgOrig As String = ""
-                If newfireJSONObj.TryGetValue("m", msgOrig) Then
+                If receivedJObject.TryGetValue("m", msgOrig) Then
                     Select Case msgOrig
                         Case pingAnswer
                             ' Stored as seconds since DateTime tick zero, not since any
@@ -206,7 +206,7 @@ Public Class clsWSClient
                             Dim hostPunchtInfo As Boolean = False
                             ' If "v" is absent, hostPunchtInfo stays False and the router path
                             ' is used.
-                            If newfireJSONObj.TryGetValue("v", hostPunchtInfo) Then
+                            If receivedJObject.TryGetValue("v", hostPunchtInfo) Then
                             End If
 
                             ' A forced router connection overrides the host's answer.
@@ -224,9 +224,9 @@ Public Class clsWSClient
                             End If
 
                         Case "tcppunch"
-                            Dim nfValue As JToken = Nothing
-                            If newfireJSONObj.TryGetValue("v", nfValue) Then
-                                Dim pt = clsPunchThroughHelper.Deserialize(Of clsPunchThroughHelper)(nfValue.ToString())
+                            Dim tcpValue As JToken = Nothing
+                            If receivedJObject.TryGetValue("v", tcpValue) Then
+                                Dim pt = clsPunchThroughHelper.Deserialize(Of clsPunchThroughHelper)(tcpValue.ToString())
                                 myPunchtrough = pt
                                 ' Only step 4 is acted on. Other steps are stored and
                                 ' otherwise ignored.

@@ -119,11 +119,11 @@ Public Class clsWSClientHostRouter
     Private Sub MyWSClient_TextFrameReceived(sender As Object, e As WebSockets.Events.TextFrameEventArgs)
         Try
             RaiseEventTextReceived(sender, e)
-            Dim newfireJSONObj = JObject.Parse(e.Text)
-            If newfireJSONObj IsNot Nothing Then
-                RaiseEventJObjectReceived(sender, newfireJSONObj)
+            Dim receivedJObject = JObject.Parse(e.Text)
+            If receivedJObject IsNot Nothing Then
+                RaiseEventJObjectReceived(sender, receivedJObject)
                 Dim msgOrig As String = ""
-                If newfireJSONObj.TryGetValue("m", msgOrig) Then
+                If receivedJObject.TryGetValue("m", msgOrig) Then
                     Select Case msgOrig
                         Case pingAnswer
                             LastReceivedPing = TimeSpan.FromTicks(DateTime.Now.Ticks).TotalSeconds

@@ -248,8 +248,8 @@ Public MustInherit Class clsWebsocketSenderBase
         If String.IsNullOrWhiteSpace(password) Then Return False
 
         ' The interval is given in seconds and converted to milliseconds: 10 gives 10000.
-        Dim ispLogin As ILogin = New clsLogin(_Socket, waitingInterval * 1000, False, "ViewerLogin", Nothing)
-        Dim ret As clsHostLoginResultArgs = ispLogin.SendAndWaitForLoginRequest(username, password)
+        Dim loginRequest As ILogin = New clsLogin(_Socket, waitingInterval * 1000, False, "ViewerLogin", Nothing)
+        Dim ret As clsHostLoginResultArgs = loginRequest.SendAndWaitForLoginRequest(username, password)
         Return ret.WasSuccessful
     End Function
 
@@ -510,8 +510,6 @@ Public MustInherit Class clsWebsocketSenderBase
                                                                   If succes Then
                                                                       Return
                                                                   End If
-
-                                                                  Dim s = args.PropertyName
 
                                                                   If token.IsCancellationRequested Then
                                                                       progress?.Report("Reload: Received answer, but operation was cancelled")

@@ -64,8 +64,8 @@ Public Class XamlParserStopwatch
         For Each item In _TrackedTimes
             timingDetail.AppendLine($"-> {item.Value} ms ({item.Key})")
         Next
-        Dim s1 As String = SiMon_Languages.Resources.total_detail
-        Dim debugMessage As String = String.Format(s1, totalTime, timingDetail.ToString)
+        Dim totalDetailFormat As String = SiMon_Languages.Resources.total_detail
+        Dim debugMessage As String = String.Format(totalDetailFormat, totalTime, timingDetail.ToString)
         Debug.WriteLine(debugMessage)
     End Sub
 End Class

@@ -48,7 +48,7 @@ Public Class clsConfigBeckhoffNet
             ' Parsed as hexadecimal, with an optional 0x prefix. For example, "F020" gives 61472.
             ' Text that is not valid hex throws after _ReadGrp has already taken the new value,
             ' and ReadGrpUInt32 keeps its old number.
-            ReadGrpUInt32 = CType(Convert.ToUInt32(_ReadGrp, 16), UInt32)
+            ReadGrpUInt32 = Convert.ToUInt32(_ReadGrp, 16)
         End Set
     End Property
     Public ReadGrpUInt32 As UInt32
@@ -61,7 +61,7 @@ Public Class clsConfigBeckhoffNet
         Set(ByVal value As String)
             _WriteGrp = value
             ' Same hexadecimal parsing and failure behaviour as ReadGrp.
-            WriteGrpUInt32 = CType(Convert.ToUInt32(_WriteGrp, 16), UInt32)
+            WriteGrpUInt32 = Convert.ToUInt32(_WriteGrp, 16)
         End Set
     End Property
     Public WriteGrpUInt32 As UInt32
@@ -74,7 +74,7 @@ Public Class clsConfigBeckhoffNet
         Set(ByVal value As String)
             _ReadOfs = value
             ' Same hexadecimal parsing and failure behaviour as ReadGrp.
-            ReadOfsUInt32 = CType(Convert.ToUInt32(_ReadOfs, 16), UInt32)
+            ReadOfsUInt32 = Convert.ToUInt32(_ReadOfs, 16)
         End Set
     End Property
     Public ReadOfsUInt32 As UInt32
@@ -87,7 +87,7 @@ Public Class clsConfigBeckhoffNet
         Set(ByVal value As String)
             _WriteOfs = value
             ' Same hexadecimal parsing and failure behaviour as ReadGrp.
-            WriteOfsUInt32 = CType(Convert.ToUInt32(_WriteOfs, 16), UInt32)
+            WriteOfsUInt32 = Convert.ToUInt32(_WriteOfs, 16)
         End Set
     End Property
     Public WriteOfsUInt32 As UInt32

@@ -29,10 +29,10 @@ Partial Public MustInherit Class clsCacheBase
             If DK Is Nothing Then Exit Sub
             Dim DKX As clsDataKonfig = Nothing
             If NewDKCacheDictionary.TryGetValue(DK.sName, DKX) Then
-                ' Only an existing entry whose ID is -1337 is overwritten in place. For any
+                ' Only an existing entry whose ID is SystemDKID is overwritten in place. For any
                 ' other existing entry the call changes nothing, and the caller's DK stays out
                 ' of the cache.
-                If DKX.ID = -1337 Then
+                If DKX.ID = clsDataKonfig.SystemDKID Then
                     DKX.LastValueTriggerEnabled = False
                     Dim DKProperties = DKX.GetType.GetProperties
                     For Each propInfo In DKProperties

@@ -25,19 +25,16 @@ Partial Public MustInherit Class clsCacheBase
             ' With skipEncryption set, FileEncrypter stays Nothing and every module reads its file
             ' as plain XML.
             If Not skipEncryption Then
-                Dim q = CryptPass
-
                 ' Nothing selects the instance cipher, and any other value builds a new one from
                 ' the passphrase and AES_Salt.
-                If q Is Nothing Then
+                If CryptPass Is Nothing Then
                     FileEncrypter = xNetAES
                 Else
-                    'q is string
-                    FileEncrypter = New CryptWithSalt(SecureStrings.ConvertToSecureString(q), AES_Salt)
+                    FileEncrypter = New CryptWithSalt(SecureStrings.ConvertToSecureString(CryptPass), AES_Salt)
                 End If
             End If
 
-            Dim Proceed As Boolean = False
+            Dim importFailed As Boolean = False
             Dim aktVorgang As String = ""
             ' Each key is the caption used in progress messages and in moduleWithError. Each
             ' handler returns False on its own failure rather than throwing.
@@ -83,7 +80,7 @@ Partial Public MustInherit Class clsCacheBase
             For Each item As KeyValuePair(Of String, Func(Of clsImportSettings, Boolean)) In helpArray
                 ' Once a module has failed, all later entries are skipped without being called, so
                 ' modules after the first failure are never imported.
-                If Proceed Then Continue For
+                If importFailed Then Continue For
 
                 Dim caption = item.Key
                 Dim handler = item.Value
@@ -95,16 +92,16 @@ Partial Public MustInherit Class clsCacheBase
                 Else
                     If progress IsNot Nothing Then progress.Report(New clsDateString($"Importing {caption} had some issues"))
                     aktVorgang = caption
-                    Proceed = True
+                    importFailed = True
                 End If
 
-                If Proceed Then
-                    ' Set only once, because Proceed blocks every later handler from running.
+                If importFailed Then
+                    ' Set only once, because importFailed blocks every later handler from running.
                     moduleWithError = aktVorgang
                 End If
             Next
 
-            Return Not Proceed
+            Return Not importFailed
         Catch ex As Exception
             LogError(ex, True)
         End Try

@@ -23,7 +23,7 @@ Partial Public MustInherit Class clsCacheBase
             ' one. A Nothing DirPfad makes Path.Combine throw, which lands in the catch block. An
             ' empty DirPfad yields just "HostWebsocketConnector.txt", which resolves against the
             ' process's current directory.
-            Dim s2 As String = System.IO.Path.Combine(DirPfad, "HostWebsocketConnector.txt")
+            Dim exportFilePath As String = System.IO.Path.Combine(DirPfad, "HostWebsocketConnector.txt")
             Dim myEncrString As String = ""
 
             Dim objStreamWriter As System.IO.TextWriter
@@ -49,14 +49,14 @@ Partial Public MustInherit Class clsCacheBase
 
             ' Both branches end with the same content on disk. The existence check only decides
             ' whether an empty file is created first.
-            If Not File.Exists(s2) Then
+            If Not File.Exists(exportFilePath) Then
                 ' The handle returned by File.Create must be disposed before the StreamWriter
                 ' below opens the same path. That handle does not share write access, so the
                 ' second open would fail while it stays open. If the write below then fails, this
                 ' leaves an empty file in place.
-                File.Create(s2).Dispose()
+                File.Create(exportFilePath).Dispose()
 
-                objStreamWriter = New StreamWriter(s2)
+                objStreamWriter = New StreamWriter(exportFilePath)
                 ' WriteLine puts a line terminator after the string. The file content is the XML
                 ' or encrypted text followed by Environment.NewLine, and a reader that takes the
                 ' whole file text gets that terminator too.
@@ -66,7 +66,7 @@ Partial Public MustInherit Class clsCacheBase
                 ' Opening a StreamWriter on a path without an append flag truncates an existing
                 ' file. This branch therefore replaces the previous export rather than adding to
                 ' it, and the old content is gone before the new string is written.
-                objStreamWriter = New StreamWriter(s2)
+                objStreamWriter = New StreamWriter(exportFilePath)
                 objStreamWriter.Write("")
                 objStreamWriter.WriteLine(myEncrString)
                 objStreamWriter.Close()

@@ -142,7 +142,7 @@ Public Module modDataKonfigExtensions
         ' configuration.
         If dk.sName.StartsWith("@", StringComparison.OrdinalIgnoreCase) = True Then
             Return True
-        ElseIf dk.ID = -1337 Or dk.ID = -999 Then
+        ElseIf dk.ID = clsDataKonfig.SystemDKID Or dk.ID = -999 Then
             Return True
         ElseIf _SystemDKNames.Contains(dk.sName) = True Then
             Return True
