@@ -20,7 +20,7 @@ Public Class ProgressArgs
     Private Sub New(ByVal errorValue As Exception, Optional messageText As String = "")
         Me.Error = errorValue
         Me.Message = messageText
-        Me.Type = ProgressType.Info
+        Me.Type = ProgressType.Error
         Me.Timestamp = DateTime.Now
     End Sub
 
