@@ -44,6 +44,7 @@ Public Class clsInitRequest : Implements IInitRequest
     Public Function SendAndWaitForInitRequest() As clsInitRequestResultArgs Implements IInitRequest.SendAndWaitForInitRequest
         Try
             SendMessage("Trying to send init request and waiting for answer")
+            ResetStatusVariables()
             ' Both handlers are attached and the timer started before the request goes out, so a
             ' reply that arrives quickly is not missed.
             AddHandler _TimeoutTimer.Elapsed, AddressOf TimeoutTimerElapsedHandler
