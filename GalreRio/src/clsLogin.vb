@@ -13,6 +13,7 @@ Public Class clsLogin
     Private _LoginWasSuccessful As Boolean
     Private _StartupSchema As String
     Private _UserXamlTag As String
+    Private _RequestSocket As IWebsocket
 
     Public Sub New(Optional socket As IWebsocket = Nothing, Optional timeoutInterval As Integer = 10000, Optional sendMessages As Boolean = False, Optional loggingSystem As String = "SiMonLogin", Optional options As clsHostLoginOptions = Nothing)
         MyBase.New(timeoutInterval, sendMessages, loggingSystem)
@@ -40,6 +41,7 @@ Public Class clsLogin
 
         Try
             SendMessage("Trying to login, waiting for either timeout, cancellation or connection response")
+            _RequestSocket = socket
             ' Both handlers are attached and the timer is started before the request is sent, so a
             ' fast reply or an early timeout is not missed.
             AddHandler _TimeoutTimer.Elapsed, AddressOf TimeoutTimerElapsedHandler
@@ -73,6 +75,7 @@ Public Class clsLogin
 
         Try
             SendMessage("Trying to login, waiting for either timeout, cancellation or connection response")
+            _RequestSocket = socket
             AddHandler _TimeoutTimer.Elapsed, AddressOf TimeoutTimerElapsedHandler
             AddHandler socket.TextReceived, AddressOf WebsocketReceivedHandler
             RestartTimer(_TimeoutTimer, _TimeoutInterval)
@@ -106,7 +109,7 @@ Public Class clsLogin
             Return New clsHostLoginResultArgs(UnsuccessfulHostRequestReason.CouldNotLogin, UnsuccessfulHostRequestReason.NoPayload)
         ElseIf _LoginWasSuccessful Then
             SendMessage("Login successful")
-            Return New clsHostLoginResultArgs(_Socket, _StartupSchema, _UserXamlTag)
+            Return New clsHostLoginResultArgs(_RequestSocket, _StartupSchema, _UserXamlTag)
         Else
             ' The host answered "false", so the login failed with no second reason.
             Return New clsHostLoginResultArgs(UnsuccessfulHostRequestReason.CouldNotLogin)
