@@ -162,7 +162,7 @@ Public MustInherit Class clsWSBase
         End Get
         Set(ByVal Value As Boolean)
             _wasManuallyKilled = Value
-            OnPropertyChanged("wasManuallyKilled")
+            OnPropertyChanged(NameOf(WasManuallyKilled))
         End Set
     End Property
 
@@ -231,7 +231,7 @@ Public MustInherit Class clsWSBase
             ' Stores the value and raises PropertyChanged on every set. Events only follow if the
             ' value differs from the last seen state.
             _connectionUseable = Value
-            OnPropertyChanged("connectionUseable")
+            OnPropertyChanged(NameOf(ConnectionUsable))
             CheckIfConnectionUseable()
         End Set
     End Property
@@ -265,7 +265,7 @@ Public MustInherit Class clsWSBase
         End Get
         Set(ByVal Value As Double)
             _lastreceivedPing = Value
-            OnPropertyChanged("lastreceivedPing")
+            OnPropertyChanged(NameOf(LastReceivedPing))
         End Set
     End Property
 
