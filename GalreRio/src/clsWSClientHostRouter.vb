@@ -15,6 +15,8 @@ Public Class clsWSClientHostRouter
 
     Public MyWSClient As WebSocketClient = Nothing
     Public InitThread As Thread = Nothing
+    Private ReadOnly pingTimerLock As New Object
+    Private pingTimerActive As Boolean = False
 
     Sub New(ByVal NewInitInfo As clsWSInitInfo)
         MyBase.New(NewInitInfo)
@@ -67,7 +69,10 @@ Public Class clsWSClientHostRouter
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            WebSocketPingTimer.Start()
+            SyncLock pingTimerLock
+                pingTimerActive = True
+                WebSocketPingTimer.Start()
+            End SyncLock
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -76,7 +81,9 @@ Public Class clsWSClientHostRouter
     Private Sub WebSocketPingTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs)
         Try
             If skipPingTimer Then
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
                 Exit Sub
             End If
 
@@ -88,10 +95,12 @@ Public Class clsWSClientHostRouter
 
             End If
             ' Once killed by hand the timer is not re-armed and pinging stops.
-            If Not WasManuallyKilled Then
+            If Not WasManuallyKilled AndAlso pingTimerActive Then
                 Dim pingjobj = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(MyWSClient.WebSocketServiceID, pingMessage)
                 SendWebSocket(pingjobj)
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
             End If
         Catch ex As Exception
             LogError(ex)
@@ -102,7 +111,10 @@ Public Class clsWSClientHostRouter
     Private Sub MyWSClient_ConnectionClosed(sender As Object, e As EventArgs)
         Try
             If WebSocketPingTimer IsNot Nothing Then
-                WebSocketPingTimer.Stop()
+                SyncLock pingTimerLock
+                    pingTimerActive = False
+                    WebSocketPingTimer.Stop()
+                End SyncLock
             End If
 
             ' Cleared on every close. Only a later ping answer sets it back.
