@@ -221,8 +221,10 @@ Public MustInherit Class clsWebsocketSenderBase
             End If
 
 
-        Catch ex As Exception
+        Catch ex As OperationCanceledException
             progress?.Report("Operation has been cancelled")
+        Catch ex As Exception
+            progress?.Report(ex.Message)
         Finally
             ' Cleanup order matters: stop the timer, detach every handler and drop the callback
             ' before returning, so a late tick or answer cannot touch this call's locals
@@ -537,10 +539,11 @@ Public MustInherit Class clsWebsocketSenderBase
                                                                     progress?.Report("Reload: Operation has been cancelled")
                                                                     Return
                                                                 ElseIf e.SignalTime >= EndTime Then
-                                                                    ' Reaching the deadline sets succes, so a reload
-                                                                    ' that times out returns True; only a changed value
-                                                                    ' other than 1, or cancellation, gives False.
-                                                                    succes = True
+                                                                    ' Reaching the deadline marks the wait as
+                                                                    ' interrupted, so a reload that times out returns
+                                                                    ' False, as do a changed value other than 1 and
+                                                                    ' cancellation.
+                                                                    interruped = True
                                                                     progress?.Report("Reload: Operation timed out")
                                                                     resetevent.Set()
                                                                 Else
