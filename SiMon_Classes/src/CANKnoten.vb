@@ -134,7 +134,7 @@ Public Class CANKnoten
             ' first use.
             _lastDigitalSent = New DateTime(2016, 1, 1, 0, 0, 0)
             _lastDigitalSent2 = New DateTime(2016, 1, 1, 0, 0, 0)
-            For j As Integer = 1 To 4
+            For j As Integer = 1 To 8
                 _lastBlockSent(j) = New DateTime(2016, 1, 1, 0, 0, 0)
             Next
         Catch ex As Exception
