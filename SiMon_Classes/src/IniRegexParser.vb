@@ -108,7 +108,7 @@ Public Class IniRegexParser
 
         'Add crypt, if given
         If crypt IsNot Nothing Then
-            ' When the Crypt key is absent, the class default CryptPW is kept.
+            ' When the Crypt key is absent or empty, the class default CryptPW is kept.
             data.CryptPW = crypt
         End If
 
@@ -295,8 +295,8 @@ Public Class IniRegexParser
     End Function
 
     ''' <summary>
-    ''' Returns Nothing when the key is absent, so the caller keeps the default CryptPW. A present
-    ''' key is always decrypted.
+    ''' Returns Nothing when the key is absent or empty, so the caller keeps the default CryptPW. A
+    ''' present value is always decrypted.
     ''' </summary>
     Friend Function GetCrypt(iniContent As String) As SecureString
         GetCrypt = Nothing
@@ -306,6 +306,7 @@ Public Class IniRegexParser
 
         Dim masterCryptString = masterCryptMatcher.Groups(1).Value
         Dim masterCryptStringTrimmed = masterCryptString.Trim()
+        If String.IsNullOrEmpty(masterCryptStringTrimmed) Then Return Nothing
 
         'Decrypt
         Dim decryptedValue = DecryptPasswordString(masterCryptStringTrimmed)
