@@ -257,7 +257,7 @@ Public Class MacroTriggerParserService
             ' B, A,,A\r\n" gives A and B.
             Dim tempTrigger As String = triggerWord.Trim()
             ' The set uses its default comparer, so "a" and "A" both stay.
-            If unique.Contains(tempTrigger) Then Continue For
+            If tempTrigger.Length = 0 OrElse unique.Contains(tempTrigger) Then Continue For
 
             unique.Add(tempTrigger)
         Next
