@@ -119,8 +119,8 @@ Public Module PortingFromFramework
     Public Function IsDBNull(sender As Object) As Boolean
 
         Dim result As Boolean
-        ' sender must not be Nothing, because calling Equals on Nothing throws.
-        result = sender.Equals(System.DBNull.Value)
+        ' Nothing is not a DBNull value.
+        result = (sender IsNot Nothing) AndAlso sender.Equals(System.DBNull.Value)
 
         Return result
 
