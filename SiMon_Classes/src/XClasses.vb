@@ -29,6 +29,7 @@ Public Class clsUserSchema
         End Get
         Set(ByVal value As Int64)
             m_ID = value
+            NotifyPropertyChanged("ID")
         End Set
     End Property
 
@@ -39,6 +40,7 @@ Public Class clsUserSchema
         End Get
         Set(ByVal value As long)
             m_userID = value
+            NotifyPropertyChanged("userID")
         End Set
     End Property
 
@@ -49,6 +51,7 @@ Public Class clsUserSchema
         End Get
         Set(ByVal value As long)
             m_schemaID = value
+            NotifyPropertyChanged("schemaID")
         End Set
     End Property
 
@@ -59,6 +62,7 @@ Public Class clsUserSchema
         End Get
         Set(ByVal value As long)
             m_istOnline = value
+            NotifyPropertyChanged("istOnline")
         End Set
     End Property
 End Class
