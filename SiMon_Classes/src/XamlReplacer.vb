@@ -145,6 +145,7 @@ Partial Public MustInherit Class XamlReplacer
             If _DebuggerVersion Then LogInfo($"{NameOf(ReplaceSimonDKs)}: {watch.ElapsedMilliseconds}", True)
         Catch ex As Exception
             LogError(ex, True)
+            newSchema = If(inputS, "")
         End Try
         Return newSchema
     End Function
@@ -179,6 +180,7 @@ Partial Public MustInherit Class XamlReplacer
             If _DebuggerVersion Then LogInfo($"{NameOf(ReplaceSDKs)}: {watch.ElapsedMilliseconds}", True)
         Catch ex As Exception
             LogError(ex, True)
+            newSchema = If(inputS, "")
         End Try
         Return newSchema
     End Function
@@ -192,9 +194,9 @@ Partial Public MustInherit Class XamlReplacer
         Dim newSchema As String = ""
         Try
             ' Syntax: <!-- @VIEWERVERSION op x.y[.z][!] content @VIEWERVERSION -->, optionally
-            ' followed by else content and <!-- @VIEWERVERSION ELSE -->. The else body is
-            ' greedy and extends to the last ELSE marker in the input.
-            Dim versionRegex As New System.Text.RegularExpressions.Regex("(\<\!--\s*\@VIEWERVERSION ([<>!=]=?)?(\d+\.\d+(\.\d+)?)(!)?\s*([\s\S]*?)@VIEWERVERSION\s*-->(([\S\s]*)<!-- @VIEWERVERSION ELSE -->)?)")
+            ' followed by else content and <!-- @VIEWERVERSION ELSE -->. The else body
+            ' ends at the next ELSE marker and holds no other version section.
+            Dim versionRegex As New System.Text.RegularExpressions.Regex("(\<\!--\s*\@VIEWERVERSION ([<>!=]=?)?(\d+\.\d+(\.\d+)?)(!)?\s*([\s\S]*?)@VIEWERVERSION\s*-->(((?:(?!<!--\s*@VIEWERVERSION)[\S\s])*)<!-- @VIEWERVERSION ELSE -->)?)")
             Dim IncludeMatcheval As New MatchEvaluator(
                             Function(match As System.Text.RegularExpressions.Match)
                                 ' Group 0 = everything
