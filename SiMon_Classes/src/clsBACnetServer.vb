@@ -60,8 +60,8 @@ Public Class clsBACnetProperty
     Inherits ObservableObject
     Implements IDevOpsChangeable(Of clsBACnetProperty)
 
-    <XmlIgnore> Private _myDK As clsDataKonfig
-    Public Property myDK As clsDataKonfig
+    Private _myDK As clsDataKonfig
+    <XmlIgnore> Public Property myDK As clsDataKonfig
         Get
             Return _myDK
         End Get
