@@ -248,6 +248,7 @@ Partial Public MustInherit Class clsCacheBase
                 TrySync(New Action(Sub() addXNSystem()), threadContext)
             End If
         Catch ex As Exception
+            LogError(ex, True)
         End Try
     End Sub
     Public Function GetXNSystemEntry(_bez As String) As clsXNSystem
