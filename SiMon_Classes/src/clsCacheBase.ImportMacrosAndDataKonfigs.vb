@@ -13,6 +13,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportMacros(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -23,7 +24,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Macros" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 ' With no encrypter the file is read as plain XML. Otherwise the returned reader
                 ' replaces the file reader, and that one is closed below.
                 If Not PortingFromFramework.IsNothing(encrypter) Then
@@ -118,6 +119,7 @@ Partial Public MustInherit Class clsCacheBase
             ' An exception stops the loop part way. Entries already updated or added stay as they
             ' are, and the caller only sees False.
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -127,6 +129,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportMacrovorlagen(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -135,7 +138,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Macrovorlagen" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -174,6 +177,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -187,6 +191,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportExport(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -195,7 +200,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Exports" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -228,6 +233,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -241,6 +247,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportS7(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -249,7 +256,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "s7" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -288,6 +295,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -301,6 +309,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportBilder(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -309,7 +318,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Bilder" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -357,6 +366,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -366,6 +376,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigCMICGINET(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -376,7 +387,7 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedCMICGINET As ObservableCollection(Of clsConfigCMICGINET)
 
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -395,6 +406,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -404,6 +416,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportNeuralNets(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -414,7 +427,7 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedNeuralNets As ObservableCollection(Of clsConfigNeuralNet)
 
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -433,6 +446,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -446,6 +460,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Overridable Function ImportDataKonfigs(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -454,7 +469,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "DataKonfigs" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -514,6 +529,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -523,6 +539,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportMailClients(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -531,7 +548,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Mailing" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -567,6 +584,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -576,6 +594,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigAPIClasses(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -586,7 +605,7 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedConfigAPIClasses As ObservableCollection(Of clsConfigApiClass)
 
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -605,6 +624,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
@@ -614,6 +634,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigAPIMethods(importSettings As clsImportSettings) As Boolean
 
+        Dim reader1 As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -624,7 +645,7 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedConfigAPIMethods As ObservableCollection(Of clsConfigApiMethod)
 
-                Dim reader1 As TextReader = New StreamReader(myFilepath)
+                reader1 = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
                     reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
                 End If
@@ -643,6 +664,7 @@ Partial Public MustInherit Class clsCacheBase
 
         Catch ex As Exception
             LogError(ex, True)
+            If reader1 IsNot Nothing Then reader1.Close()
             Return False
         End Try
 
