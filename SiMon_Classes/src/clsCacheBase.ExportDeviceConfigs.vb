@@ -200,11 +200,10 @@ Partial Public MustInherit Class clsCacheBase
             Using writer = New StringWriter()
                 ' Only entries with an ID of 0 or more whose sName does not start with "@" are
                 ' written. For example, an entry with ID -1 or sName "@x" stays out of the
-                ' file. VB's And evaluates both sides, so an entry with an empty or Nothing
-                ' sName throws here whatever its ID. The whole export then goes to the log,
-                ' and the previous DataKonfigs.txt is kept. ToList yields the List the
-                ' serializer above was built for.
-                serializer.Serialize(writer, NewDKCacheDictionary.Values.Where(Function(x) x.ID >= 0 And x.sName(0) <> "@").ToList)
+                ' file. Left returns "" for an empty or Nothing sName, so such an entry does
+                ' not start with "@" and is written like any other. ToList yields the List
+                ' the serializer above was built for.
+                serializer.Serialize(writer, NewDKCacheDictionary.Values.Where(Function(x) x.ID >= 0 And Left(x.sName, 1) <> "@").ToList)
                 If myEncrypter Is Nothing Then
                     OutputString = writer.ToString()
                 Else
