@@ -27,6 +27,7 @@ Public Class clsConfigS7Base
     ''' changed.
     ''' </summary>
     Private Sub NotifyPropertyChanged(Optional info As String = Nothing)
+        If info IsNot Nothing AndAlso info.StartsWith("set_", StringComparison.Ordinal) Then info = info.Substring(4)
         RaiseEvent PropertyChanged(Me, New ComponentModel.PropertyChangedEventArgs(info))
     End Sub
 
@@ -55,8 +56,8 @@ Public Class clsConfigS7Base
         End Get
         Set(ByVal value As String)
             _IP = value
-            ' Inside a setter GetCurrentMethod.Name is the accessor name, so the event reports
-            ' "set_IP", not "IP". The same holds for every setter in this file.
+            ' Inside a setter GetCurrentMethod.Name is the accessor name "set_IP"; NotifyPropertyChanged
+            ' removes the prefix, so the event reports "IP". The same holds for every setter in this file.
             NotifyPropertyChanged(Reflection.MethodBase.GetCurrentMethod.Name)
         End Set
     End Property
@@ -158,7 +159,7 @@ Public Class clsConfigS7Base
                 Case S7Types._Bit
                     Return 1
                 Case S7Types._Byte
-                    Return 2
+                    Return 1
                 Case S7Types._Char
                     Return 1
                 Case S7Types._Counter
@@ -253,6 +254,7 @@ Public Class clsConfigS7WriteConfig
     Public Event DoSome(MyRef As clsConfigS7WriteConfig)
 
     Private Sub NotifyPropertyChanged(Optional info As String = Nothing)
+        If info IsNot Nothing AndAlso info.StartsWith("set_", StringComparison.Ordinal) Then info = info.Substring(4)
         RaiseEvent PropertyChanged(Me, New ComponentModel.PropertyChangedEventArgs(info))
     End Sub
 
@@ -401,6 +403,7 @@ Public Class clsConfigS7ReadMainConfig
     Public Event PropertyChanged As ComponentModel.PropertyChangedEventHandler Implements ComponentModel.INotifyPropertyChanged.PropertyChanged
 
     Private Sub NotifyPropertyChanged(Optional info As String = Nothing)
+        If info IsNot Nothing AndAlso info.StartsWith("set_", StringComparison.Ordinal) Then info = info.Substring(4)
         RaiseEvent PropertyChanged(Me, New ComponentModel.PropertyChangedEventArgs(info))
     End Sub
 
