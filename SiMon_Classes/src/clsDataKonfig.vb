@@ -1108,12 +1108,13 @@ Public Class clsDataKonfig
 
             SyncLock SyncObjResetTimerOnLastValue
 
-                ' VB reads this as (LastValue = FallBackWert) = False, comparing the string
-                ' form with the Double. While the value differs from FallBackWert, the
-                ' countdown restarts from the full interval. Once it equals FallBackWert the
-                ' timer stops, so FallBackHit is not raised while the fallback value itself is
-                ' present.
-                If LastValue = FallBackWert = False Then
+                ' The string form is parsed with the current culture and compared with the
+                ' Double; text that is not a number counts as different. While the value
+                ' differs from FallBackWert, the countdown restarts from the full interval.
+                ' Once it equals FallBackWert the timer stops, so FallBackHit is not raised
+                ' while the fallback value itself is present.
+                Dim currentValue As Double
+                If Double.TryParse(LastValue, currentValue) = False OrElse currentValue <> FallBackWert Then
                     FallBackTimerRestart()
                 Else
                     FallBackTimerStop()
