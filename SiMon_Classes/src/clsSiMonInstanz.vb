@@ -141,7 +141,7 @@ Public Class clsSiMonInstanz
     Private Sub mytimer_tick(sender As Object, e As EventArgs)
         Try
             If myTimerCounter < 120 Then
-                myTimerCounter += 1             '60 -> entspricht einer Minute
+                System.Threading.Interlocked.Increment(myTimerCounter)             '60 -> entspricht einer Minute
             Else
                 ' The counter stays at 120, so every later tick assigns False again. No event
                 ' fires until online has been True in between.
