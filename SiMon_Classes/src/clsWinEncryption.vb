@@ -12,9 +12,9 @@ Public Class clsWinEncryption
         Try
             Dim result As String
             ' LocalMachine scope lets any account on this machine decrypt, and values do not
-            ' decrypt on another machine. ASCII turns non-ASCII characters into '?', so they do
-            ' not round-trip.
-            Dim encryptedData As Byte() = ProtectedData.Protect(System.Text.Encoding.ASCII.GetBytes(input), s_additionalEntropy, DataProtectionScope.LocalMachine)
+            ' decrypt on another machine. UTF-8 keeps non-ASCII characters, and ASCII-only
+            ' values are stored with the same bytes as before.
+            Dim encryptedData As Byte() = ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(input), s_additionalEntropy, DataProtectionScope.LocalMachine)
             result = Convert.ToBase64String(encryptedData)
             sEncrypted = result
         Catch ex As Exception
@@ -32,7 +32,7 @@ Public Class clsWinEncryption
             If String.IsNullOrWhiteSpace(input) Then Return sDecrypted
             Dim result As String
             Dim decryptedData As Byte() = ProtectedData.Unprotect(Convert.FromBase64String(input), s_additionalEntropy, DataProtectionScope.LocalMachine)
-            result = System.Text.Encoding.ASCII.GetString(decryptedData)
+            result = System.Text.Encoding.UTF8.GetString(decryptedData)
             sDecrypted = result
         Catch ex As Exception
             LogError(ex, True)
