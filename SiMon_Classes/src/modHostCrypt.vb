@@ -14,8 +14,8 @@ Public Module modHostCrypt
     }
 
     ''' <summary>
-    ''' Each item's own failures are logged inside EncryptXNSystemValue. This catch only covers the
-    ''' iteration itself.
+    ''' Failures, including those of a single item in EncryptXNSystemValue, are logged here and passed
+    ''' on to the caller.
     ''' </summary>
     Public Sub CryptSpecifiedXNSystemValues(ByRef input As ObservableCollection(Of clsXNSystem), initInfo As clsIniOutput)
         Try
@@ -25,6 +25,7 @@ Public Module modHostCrypt
 
         Catch ex As Exception
             LogError(ex)
+            Throw
         End Try
     End Sub
 
@@ -55,11 +56,7 @@ Public Module modHostCrypt
             Return
         End If
 
-        Try
-            item.WERTTEXT = BasicSiMonCrypt.EncryptWithParameters(item.WERTTEXT, initInfo.CryptPW, Nothing)
-        Catch ex As Exception
-            LogError(ex)
-        End Try
+        item.WERTTEXT = BasicSiMonCrypt.EncryptWithParameters(item.WERTTEXT, initInfo.CryptPW, Nothing)
     End Sub
 
     Private Sub DecryptXNSystemValue(item As clsXNSystem, initInfo As clsIniOutput)
