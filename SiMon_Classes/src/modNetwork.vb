@@ -87,7 +87,7 @@ Public Module modNetwork
                         client.Client.SetSocketOption(Net.Sockets.SocketOptionLevel.Socket,
                                                            Net.Sockets.SocketOptionName.DontRoute,
                                                            1)
-                        client.Client.SetSocketOption(Net.Sockets.SocketOptionLevel.Socket,
+                        client.Client.SetSocketOption(Net.Sockets.SocketOptionLevel.IP,
                                                            Net.Sockets.SocketOptionName.IpTimeToLive,
                                                            True)
                         client.EnableBroadcast = True
