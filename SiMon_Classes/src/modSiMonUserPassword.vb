@@ -8,7 +8,7 @@ Imports System.Text
 Public Module modSiMonUserPassword
 
     Public Function GenerateRandomPassword(Optional passwordLength As Integer = 15,
-                                           Optional allowedChars As String = "ABCDEFGHIJKLMNOPQRSTUFWXYZabcdefghijklmnopqrstuvwxyz1234567890!?&%$-_.",
+                                           Optional allowedChars As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890!?&%$-_.",
                                            Optional ByVal RngObj As Random = Nothing,
                                            Optional RngLengthMinIfEmpty As Integer = 15,
                                            Optional RngLengthMaxIfEmpty As Integer = 20) As String
