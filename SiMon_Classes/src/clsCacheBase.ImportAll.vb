@@ -115,6 +115,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' are kept, and a missing file counts as success.
     ''' </summary>
     Public Function ImportUsers(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -122,7 +123,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "Benutzer.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     ' The plain file reader is replaced by a reader over the decrypted content, so
@@ -173,6 +174,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -184,6 +186,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' entries not in the file are therefore dropped.
     ''' </summary>
     Public Function ImportFilterIN(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -191,7 +194,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "FilterIN.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -211,6 +214,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -222,6 +226,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' overwritten, and unmatched cached rules stay.
     ''' </summary>
     Public Function ImportRegeln(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -229,7 +234,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "Regeln.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -270,6 +275,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -281,6 +287,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' overwritten.
     ''' </summary>
     Public Function ImportMeldungen(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -288,7 +295,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "Meldungen.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -323,6 +330,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -334,6 +342,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' match.
     ''' </summary>
     Public Function ImportFormeln(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -341,7 +350,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "Formeln.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -373,6 +382,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -384,6 +394,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' instead of being merged into a collection here.
     ''' </summary>
     Public Function ImportXNSystem(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -391,7 +402,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "System.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -416,6 +427,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -427,6 +439,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' the file are lost.
     ''' </summary>
     Public Function ImportXNSystemHistory(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -434,7 +447,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "SystemHistory.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -460,6 +473,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -471,6 +485,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' match.
     ''' </summary>
     Public Function ImportSchemas(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -478,7 +493,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "Schemas.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
 
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -506,6 +521,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -517,6 +533,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' overwritten on a match.
     ''' </summary>
     Public Function ImportBasicUDP(importSettings As clsImportSettings) As Boolean
+        Dim reader As TextReader = Nothing
         Try
             Dim DirPath As String = importSettings.Path
             Dim FileEncrypter As CryptWithSalt = importSettings.Encrypter
@@ -524,7 +541,7 @@ Partial Public MustInherit Class clsCacheBase
             Dim filePath As String = Path.Combine(DirPath, "BasicUDP.txt")
 
             If File.Exists(filePath) Then
-                Dim reader As TextReader = New StreamReader(filePath)
+                reader = New StreamReader(filePath)
                 Dim cacheBasicUDP As ObservableCollection(Of clsBasicUDP)
                 If Not IsNothing(FileEncrypter) Then
                     reader = ForImportConvertAndDecrypt(reader, FileEncrypter)
@@ -557,6 +574,7 @@ Partial Public MustInherit Class clsCacheBase
             End If
         Catch ex As Exception
             LogError(ex, True)
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 

@@ -17,6 +17,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportConfigBacNetProperty(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -26,7 +27,7 @@ Partial Public MustInherit Class clsCacheBase
       ' the import directory.
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigBACnetP.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -49,6 +50,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -58,6 +60,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportConfigBacNetServerProperty(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -65,7 +68,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigBACnetSP.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -83,6 +86,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -92,6 +96,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportConfigBacNetTransportProperty(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -99,7 +104,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigBACnetT.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -117,6 +122,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -125,6 +131,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportConfigBeckhoff(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -132,7 +139,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigBeckhoff.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -149,6 +156,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -157,6 +165,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportModBusMaster(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -164,7 +173,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ModBusMaster.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -181,6 +190,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -190,6 +200,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportModBusSlave(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -197,7 +208,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ModBusSlave.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -213,6 +224,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -226,6 +238,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportGeneric(Of T)(importSettings As clsImportSettings, fileName As String, cacheCollectionAction As Action(Of ObservableCollection(Of T))) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -233,7 +246,7 @@ Partial Public MustInherit Class clsCacheBase
 
       fileName = IO.Path.Combine(sPfad, fileName)
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -251,6 +264,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -259,6 +273,7 @@ Partial Public MustInherit Class clsCacheBase
   Public Function ImportConfigSNMP(importSettings As clsImportSettings) As Boolean
 
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -266,7 +281,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigSNMP.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -281,6 +296,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -288,6 +304,7 @@ Partial Public MustInherit Class clsCacheBase
   End Function
   Public Function ImportOPCClients(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -295,7 +312,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigOPC.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -310,6 +327,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -318,6 +336,7 @@ Partial Public MustInherit Class clsCacheBase
 
   Public Function ImportConfigKNXNet(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -325,7 +344,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigKNXNet.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -341,6 +360,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -348,6 +368,7 @@ Partial Public MustInherit Class clsCacheBase
   End Function
   Public Function ImportConfigKNXr(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -355,7 +376,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigKNXr.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -374,6 +395,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -382,6 +404,7 @@ Partial Public MustInherit Class clsCacheBase
 
   Public Function ImportConfigKNXw(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -389,7 +412,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigKNXw.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -407,6 +430,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -414,6 +438,7 @@ Partial Public MustInherit Class clsCacheBase
   End Function
   Public Function ImportConfigCMICGIDATA(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -421,7 +446,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigCMICGIDATA.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -438,6 +463,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -446,6 +472,7 @@ Partial Public MustInherit Class clsCacheBase
 
   Public Function ImportConfigUDPCMIRead(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -453,7 +480,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigUDPCMIRead.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -472,6 +499,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -480,6 +508,7 @@ Partial Public MustInherit Class clsCacheBase
 
   Public Function ImportConfigUDPCMIWrite(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -487,7 +516,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "ConfigUDPCMIWrite.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -508,6 +537,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -516,6 +546,7 @@ Partial Public MustInherit Class clsCacheBase
 
   Public Function ImportHostWebsocketConnector(importSettings As clsImportSettings) As Boolean
 #Enable Warning BC42016 ' Implizite Konvertierung von "Object" in "String".
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = importSettings.Path
       Dim myEncrypterF As CryptWithSalt = importSettings.Encrypter
@@ -523,7 +554,7 @@ Partial Public MustInherit Class clsCacheBase
 
       Dim fileName As String = IO.Path.Combine(sPfad, "HostWebsocketConnector.txt")
       If IO.File.Exists(fileName) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(fileName)
+        myFileReader = New IO.StreamReader(fileName)
         If Not IsNothing(myEncrypterF) Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, myEncrypterF)
         End If
@@ -545,6 +576,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -556,6 +588,7 @@ Partial Public MustInherit Class clsCacheBase
   ''' without ".txt".
   ''' </summary>
   Public Function ImportHostWebsocketConnector(DirPfad As String, ByRef _mEncrypter As CryptWithSalt, Optional threadContext As SynchronizationContext = Nothing) As Boolean
+    Dim myFileReader As IO.TextReader = Nothing
     Try
       Dim sPfad As String = IO.Path.Combine(DirPfad, "HostWebsocketConnector.txt")
       ' Falls back to the extensionless name only when "HostWebsocketConnector.txt" does not
@@ -564,7 +597,7 @@ Partial Public MustInherit Class clsCacheBase
         sPfad = IO.Path.Combine(DirPfad, "HostWebsocketConnector")
       End If
       If IO.File.Exists(sPfad) Then
-        Dim myFileReader As IO.TextReader = New IO.StreamReader(sPfad)
+        myFileReader = New IO.StreamReader(sPfad)
         If Not _mEncrypter Is Nothing Then
           myFileReader = ForImportConvertAndDecrypt(myFileReader, _mEncrypter)
         End If
@@ -588,6 +621,7 @@ Partial Public MustInherit Class clsCacheBase
       End If
     Catch ex As Exception
       LogError(ex, True)
+      If myFileReader IsNot Nothing Then myFileReader.Close()
       Return False
     End Try
 
@@ -610,6 +644,7 @@ Partial Public MustInherit Class clsCacheBase
       ' The whole file is read into one string, because it has to be decrypted as a single
       ' block.
       Dim sContent As String = myFileReader.ReadToEnd()
+      myFileReader.Close()
       ' This assignment comes before Decrypt on purpose. If Decrypt throws, this raw-text reader
       ' is what the function returns.
       ForImportConvertAndDecrypt = New IO.StreamReader(New IO.MemoryStream(New System.Text.UTF8Encoding().GetBytes(sContent)))
