@@ -57,6 +57,8 @@ Public MustInherit Class clsWSBase
     Protected MustOverride Sub CloseAllConnections()
 
     Public WebSocketPingTimer As System.Timers.Timer = Nothing
+    Protected ReadOnly pingTimerLock As New Object
+    Protected pingTimerActive As Boolean = False
     ''' <summary>
     ''' Ping interval in milliseconds while the link is not usable. The example values ping every
     ''' second while connecting and every five seconds once usable.

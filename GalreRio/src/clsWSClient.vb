@@ -111,7 +111,10 @@ Public Class clsWSClient
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            WebSocketPingTimer.Start()
+            SyncLock pingTimerLock
+                pingTimerActive = True
+                WebSocketPingTimer.Start()
+            End SyncLock
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -121,7 +124,9 @@ Public Class clsWSClient
         Try
             ' Keeps the timer cycling without sending while pings are suspended.
             If skipPingTimer Then
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
                 Exit Sub
             End If
 
@@ -133,10 +138,12 @@ Public Class clsWSClient
 
             End If
             ' Once killed by hand the timer is not re-armed, so pinging stops for good.
-            If Not WasManuallyKilled Then
+            If Not WasManuallyKilled AndAlso pingTimerActive Then
                 Dim pingjobj = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(activeClient.WebSocketServiceID, pingMessage, "", "", "value", Nothing, GetWSBase())
                 SendWebSocket(pingjobj)
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
             End If
         Catch ex As Exception
             LogError(ex)
@@ -149,7 +156,10 @@ Public Class clsWSClient
             ' On a deliberate router drop the timer keeps running for the direct client that
             ' replaces it.
             If WebSocketPingTimer IsNot Nothing AndAlso Not routerClientWasManuallyKilled Then
-                WebSocketPingTimer.Stop()
+                SyncLock pingTimerLock
+                    pingTimerActive = False
+                    WebSocketPingTimer.Stop()
+                End SyncLock
             End If
             ' Reconnects only when the loss was not caused on purpose.
             If Not WasManuallyKilled And Not routerClientWasManuallyKilled Then
@@ -337,7 +347,10 @@ Public Class clsWSClient
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            WebSocketPingTimer.Start()
+            SyncLock pingTimerLock
+                pingTimerActive = True
+                WebSocketPingTimer.Start()
+            End SyncLock
             ConnectionUsable = True
         Catch ex As Exception
             LogError(ex)
@@ -351,7 +364,10 @@ Public Class clsWSClient
             If Not InitInfo.isRemoteConnection Then
                 ConnectionUsable = False
                 If WebSocketPingTimer IsNot Nothing Then
-                    WebSocketPingTimer.Stop()
+                    SyncLock pingTimerLock
+                        pingTimerActive = False
+                        WebSocketPingTimer.Stop()
+                    End SyncLock
                 End If
                 If Not WasManuallyKilled Then
                     firstPing = True
@@ -367,7 +383,10 @@ Public Class clsWSClient
 
                 ConnectionUsable = False
                 If WebSocketPingTimer IsNot Nothing Then
-                    WebSocketPingTimer.Stop()
+                    SyncLock pingTimerLock
+                        pingTimerActive = False
+                        WebSocketPingTimer.Stop()
+                    End SyncLock
                 End If
 
                 ' Example: first attempt at 0 s. A close at 5 s retries direct. A close at 12

@@ -15,8 +15,6 @@ Public Class clsWSClientHostRouter
 
     Public MyWSClient As WebSocketClient = Nothing
     Public InitThread As Thread = Nothing
-    Private ReadOnly pingTimerLock As New Object
-    Private pingTimerActive As Boolean = False
 
     Sub New(ByVal NewInitInfo As clsWSInitInfo)
         MyBase.New(NewInitInfo)

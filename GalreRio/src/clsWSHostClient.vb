@@ -146,7 +146,9 @@ Public Class clsWSHostClient
             ' While pings are skipped the timer is restarted without sending, so the ping loop
             ' keeps running.
             If skipPingTimer Then
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
                 Exit Sub
             End If
 
@@ -156,13 +158,15 @@ Public Class clsWSHostClient
 
             End If
             ' The timer is not restarted once the client was killed, which ends the ping loop.
-            If Not WasManuallyKilled Then
+            If Not WasManuallyKilled AndAlso pingTimerActive Then
                 ' The service ID of activeClient is used so the ping travels over whichever link
                 ' is current.
                 Dim PingMsg As JObject = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(activeClient.WebSocketServiceID, pingMessage, "", "", "value", Nothing, Me.GetWSBase, False, False)
                 SendWebSocket(PingMsg)
 
-                WebSocketPingTimer.Start()
+                SyncLock pingTimerLock
+                    If pingTimerActive Then WebSocketPingTimer.Start()
+                End SyncLock
             End If
         Catch ex As Exception
             LogError(ex)
@@ -313,7 +317,10 @@ Public Class clsWSHostClient
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
 
-            WebSocketPingTimer.Start()
+            SyncLock pingTimerLock
+                pingTimerActive = True
+                WebSocketPingTimer.Start()
+            End SyncLock
 
             ConnectionUsable = True
         Catch ex As Exception
@@ -324,7 +331,10 @@ Public Class clsWSHostClient
     Private Sub MyWSLocalClient_ConnectionClosed(sender As Object, e As EventArgs)
         Try
             If WebSocketPingTimer IsNot Nothing Then
-                WebSocketPingTimer.Stop()
+                SyncLock pingTimerLock
+                    pingTimerActive = False
+                    WebSocketPingTimer.Stop()
+                End SyncLock
             End If
             ' The link is marked unusable before a new direct attempt is started.
             ConnectionUsable = False
