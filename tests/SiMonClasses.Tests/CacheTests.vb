@@ -18,6 +18,7 @@ Public Class CacheTests
         Dim level As New clsDataKonfig With {.sName = "Level", .valuetyp = clsDataKonfig.DataKonfigTyp._Numeric, .Einheit = "m"}
         level.lastvaluenumeric = 21.5
         source.DKCacheAdd(level)
+        source.DKCacheAdd(New clsDataKonfig With {.sName = ""})
         Dim folder = NewTempFolder()
         source.ExportUsers(folder, encrypter)
         source.ExportSchemas(folder, myEncrypter:=encrypter)
@@ -106,11 +107,12 @@ Public Class CacheTests
         cache.CachedSchemaXAML.Add(New clsSchemaXAML With {.sName = "Part", .bXAML = "<TextBlock Text=""[SDK:#IN#]""/>"})
         Dim replacer As XamlReplacer = Activator.CreateInstance(replacerType, cache, "anna")
 
-        Dim result = replacer.ReplaceAll("<Grid><!-- @VIEWERVERSION >=1.0 <V/> @VIEWERVERSION --><!-- @VIEWERVERSION <1.0 <Old/> @VIEWERVERSION -->$|SimonDK:Temp|$ [SDK:Temp] [SDK:Nope] $USERTAG$" &
+        Dim result = replacer.ReplaceAll("<Grid><!-- @VIEWERVERSION >=1.0 <V/> @VIEWERVERSION --><!-- @VIEWERVERSION <1.0 <Old/> @VIEWERVERSION --><New/><!-- @VIEWERVERSION ELSE -->" &
+                                         "<!-- @VIEWERVERSION <1.0 <Old/> @VIEWERVERSION --><New/><!-- @VIEWERVERSION ELSE -->$|SimonDK:Temp|$ [SDK:Temp] [SDK:Nope] $USERTAG$" &
                                          "<SimonVis:simonInclude IncludeSchema=""Part"" ReplaceTag=""#IN#|Temp""/>" &
                                          "<SimonVis:simonInclude IncludeSchema=""Missing""/></Grid>", 1)
 
-        Assert.Equal("<Grid><V/> 21 [Temp] [@xNetViewerDkNotFound] anna<TextBlock Text=""[Temp]""/></Grid>", result.Replacement)
+        Assert.Equal("<Grid><V/> <New/><New/>21 [Temp] [@xNetViewerDkNotFound] anna<TextBlock Text=""[Temp]""/></Grid>", result.Replacement)
         Assert.Contains("Schema Missing does not exist.", replacer.GetErrorMessages())
     End Sub
 

@@ -6,7 +6,7 @@ Public Class IniFileServiceTests
         Dim iniPath = Path.Combine(folder, IniFileService.DefaultIniName)
         File.WriteAllText(iniPath, String.Join(vbCrLf, "DBTYPE=2", "# DBSERVERC=commented", "DBSERVERC= hostc ", "DBC=conf",
                                                 "DBUserC=uc", "DBPassC=pc", "DBSERVERH=hosth", "DBH=hist", "DBUserH=uh", "DBPassH=ph",
-                                                "LoggingDirectory=/var/log/simon"))
+                                                "LoggingDirectory=/var/log/simon", "Crypt="))
         Dim jiniPath = Path.Combine(folder, IniFileService.DefaultJiniName)
         File.WriteAllText(jiniPath, "{""GLOBAL"":{""DBType"":1,""DBServerC"":""c"",""DBNameC"":""n"",""DBUserC"":""u"",""DBPassC"":""p""," &
                                     """DBServerH"":""h"",""DBNameH"":""nh"",""DBUserH"":""uh"",""DBPassH"":""ph""}}")
@@ -20,6 +20,7 @@ Public Class IniFileServiceTests
         Assert.Equal("ph", output.GLOBAL.DBPassH)
         Assert.Equal("/var/log/simon", output.GLOBAL.LoggingDirectory)
         Assert.Equal(iniPath, output.OriginFilePath)
+        Assert.Equal(SecureStrings.ConvertToUnsecureString(New clsIniOutput().CryptPW), SecureStrings.ConvertToUnsecureString(output.CryptPW))
 
         Assert.True(service.ReadIniFile(jiniPath, output))
         Assert.Equal(enumDBType.firebird, output.GLOBAL.DBType)

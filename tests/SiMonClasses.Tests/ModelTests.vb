@@ -18,6 +18,7 @@ Public Class ModelTests
         Dim random = GenerateRandomPassword(12, "ab")
         Assert.Equal(12, random.Length)
         Assert.True(random.All(Function(c) c = "a"c OrElse c = "b"c))
+        Assert.Contains("V", GenerateRandomPassword(500, RngObj:=New Random(1)))
     End Sub
 
     <Fact>
@@ -43,6 +44,10 @@ Public Class ModelTests
         Dim numeric As New clsDataKonfig With {.valuetyp = clsDataKonfig.DataKonfigTyp._Numeric}
         numeric.SerialisationLastValue = "1,5"
         Assert.Equal(1.5, numeric.LastValue2Double)
+
+        Dim text As New clsDataKonfig With {.valuetyp = clsDataKonfig.DataKonfigTyp._String, .FallBackWert = 0, .FallBackZeit = 30}
+        text.SetLastValueBasedOnValueType("open")
+        Assert.Equal("open", text.LastValue)
     End Sub
 
     <Fact>
