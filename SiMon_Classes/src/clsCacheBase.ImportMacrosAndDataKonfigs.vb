@@ -13,7 +13,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportMacros(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -24,16 +24,16 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Macros" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 ' With no encrypter the file is read as plain XML. Otherwise the returned reader
                 ' replaces the file reader, and that one is closed below.
                 If Not PortingFromFramework.IsNothing(encrypter) Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsMacro)))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsMacro)))
                 ' This local shares its name with the cache field, so inside this block the bare
                 ' name is the file's list and Me.CachedMacros is the cache.
-                Dim CachedMacros As ObservableCollection(Of clsMacro) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsMacro))
+                Dim CachedMacros As ObservableCollection(Of clsMacro) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsMacro))
 
                 For Each Macro As clsMacro In CachedMacros
                     ' Entries are matched by sName. If the cache holds the name more than once,
@@ -109,17 +109,17 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedMacros = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             ' An exception stops the loop part way. Entries already updated or added stay as they
             ' are, and the caller only sees False.
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -129,7 +129,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportMacrovorlagen(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -138,12 +138,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Macrovorlagen" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsMacroVorlage)))
-                Dim CachedMacroVorlagen As ObservableCollection(Of clsMacroVorlage) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsMacroVorlage))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsMacroVorlage)))
+                Dim CachedMacroVorlagen As ObservableCollection(Of clsMacroVorlage) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsMacroVorlage))
 
                 For Each MacroVorlage As clsMacroVorlage In CachedMacroVorlagen
                     If Me.CachedMacroVorlagen.Select(Function(y) y.sName).Contains(MacroVorlage.sName) Then
@@ -169,15 +169,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedMacroVorlagen = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -191,7 +191,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportExport(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -200,12 +200,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Exports" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsExport)))
-                Dim CachedExports As ObservableCollection(Of clsExport) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsExport))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsExport)))
+                Dim CachedExports As ObservableCollection(Of clsExport) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsExport))
 
                 For Each Export As clsExport In CachedExports
                     If Me.CachedExports.Select(Function(y) y.sName).Contains(Export.sName) Then
@@ -225,15 +225,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedExports = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -247,7 +247,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportS7(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -256,12 +256,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "s7" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If Not PortingFromFramework.IsNothing(encrypter) Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsConfigS7Base)))
-                Dim CachedS7Config As ObservableCollection(Of clsConfigS7Base) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsConfigS7Base))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsConfigS7Base)))
+                Dim CachedS7Config As ObservableCollection(Of clsConfigS7Base) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsConfigS7Base))
 
                 For Each S7Conf As clsConfigS7Base In CachedS7Config
                     If Me.CachedS7Config.Select(Function(y) y.sName).Contains(S7Conf.sName) Then
@@ -287,15 +287,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedS7Config = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -309,7 +309,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Function ImportBilder(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -318,12 +318,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Bilder" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsBilder)))
-                Dim CachedImages As ObservableCollection(Of clsBilder) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsBilder))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsBilder)))
+                Dim CachedImages As ObservableCollection(Of clsBilder) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsBilder))
 
                 Dim found As Boolean = False
                 Dim index As Integer = -1
@@ -358,15 +358,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedImages = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -376,7 +376,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigCMICGINET(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -387,26 +387,26 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedCMICGINET As ObservableCollection(Of clsConfigCMICGINET)
 
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsConfigCMICGINET)))
-                CachedCMICGINET = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsConfigCMICGINET))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsConfigCMICGINET)))
+                CachedCMICGINET = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsConfigCMICGINET))
 
                 ' Unlike the name-matched imports, this one checks nothing against the existing
                 ' entries. Everything read from the file is handed to AddRange as a whole.
                 TrySync(Sub() Me.ConfigCGIRead_Collect_Net.AddRange(CachedCMICGINET), context)
 
-                reader1.Close()
+                reader.Close()
                 CachedCMICGINET = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -416,7 +416,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportNeuralNets(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -427,26 +427,26 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedNeuralNets As ObservableCollection(Of clsConfigNeuralNet)
 
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsConfigNeuralNet)))
-                CachedNeuralNets = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsConfigNeuralNet))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsConfigNeuralNet)))
+                CachedNeuralNets = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsConfigNeuralNet))
 
                 ' Same as the CMICGINET import: the file's nets are passed on without any name
                 ' check against the cache.
                 TrySync(Sub() Me.CachedNeuralNetConfig.AddRange(CachedNeuralNets), context)
 
-                reader1.Close()
+                reader.Close()
                 CachedNeuralNets = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -460,7 +460,7 @@ Partial Public MustInherit Class clsCacheBase
     ''' </summary>
     Public Overridable Function ImportDataKonfigs(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -469,12 +469,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "DataKonfigs" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(List(Of clsDataKonfig)))
-                Dim CachedDataKonfigs As List(Of clsDataKonfig) = DirectCast(deserial1.Deserialize(reader1), List(Of clsDataKonfig))
+                Dim deserializer As New XmlSerializer(GetType(List(Of clsDataKonfig)))
+                Dim CachedDataKonfigs As List(Of clsDataKonfig) = DirectCast(deserializer.Deserialize(reader), List(Of clsDataKonfig))
 
                 For Each DK_LastValue As clsDataKonfig In CachedDataKonfigs
                     'lastvalueupdate-Wert korrigieren, falls dessen Datum ungültig ist
@@ -521,15 +521,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedDataKonfigs = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -539,7 +539,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportMailClients(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -548,12 +548,12 @@ Partial Public MustInherit Class clsCacheBase
             Dim myFilepath As String = Path.Combine(datapath, "Mailing" & ".txt")
 
             If IO.File.Exists(myFilepath) Then
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsMail)))
-                Dim CachedMails As ObservableCollection(Of clsMail) = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsMail))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsMail)))
+                Dim CachedMails As ObservableCollection(Of clsMail) = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsMail))
 
                 For Each Mail As clsMail In CachedMails
                     ' Mail accounts are matched by sName, and the first cached account with that
@@ -576,15 +576,15 @@ Partial Public MustInherit Class clsCacheBase
                     End If
                 Next
 
-                reader1.Close()
+                reader.Close()
                 CachedMails = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -594,7 +594,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigAPIClasses(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -605,26 +605,26 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedConfigAPIClasses As ObservableCollection(Of clsConfigApiClass)
 
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsConfigApiClass)))
-                CachedConfigAPIClasses = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsConfigApiClass))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsConfigApiClass)))
+                CachedConfigAPIClasses = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsConfigApiClass))
 
                 ' No name matching here. The whole collection read from the file is passed to
                 ' AddRange.
                 TrySync(Sub() Me.ConfigApiClass_Collect.AddRange(CachedConfigAPIClasses), context)
 
-                reader1.Close()
+                reader.Close()
                 CachedConfigAPIClasses = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
@@ -634,7 +634,7 @@ Partial Public MustInherit Class clsCacheBase
 
     Public Function ImportConfigAPIMethods(importSettings As clsImportSettings) As Boolean
 
-        Dim reader1 As TextReader = Nothing
+        Dim reader As TextReader = Nothing
         Try
             Dim datapath As String = importSettings.Path
             Dim encrypter As CryptWithSalt = importSettings.Encrypter
@@ -645,26 +645,26 @@ Partial Public MustInherit Class clsCacheBase
             If IO.File.Exists(myFilepath) Then
                 Dim CachedConfigAPIMethods As ObservableCollection(Of clsConfigApiMethod)
 
-                reader1 = New StreamReader(myFilepath)
+                reader = New StreamReader(myFilepath)
                 If PortingFromFramework.IsNothing(encrypter) = False Then
-                    reader1 = ForImportConvertAndDecrypt(reader1, encrypter)
+                    reader = ForImportConvertAndDecrypt(reader, encrypter)
                 End If
-                Dim deserial1 As New XmlSerializer(GetType(ObservableCollection(Of clsConfigApiMethod)))
-                CachedConfigAPIMethods = DirectCast(deserial1.Deserialize(reader1), ObservableCollection(Of clsConfigApiMethod))
+                Dim deserializer As New XmlSerializer(GetType(ObservableCollection(Of clsConfigApiMethod)))
+                CachedConfigAPIMethods = DirectCast(deserializer.Deserialize(reader), ObservableCollection(Of clsConfigApiMethod))
 
                 ' No name matching here. The whole collection read from the file is passed to
                 ' AddRange.
                 TrySync(Sub() Me.ConfigApiMethod_Collect.AddRange(CachedConfigAPIMethods), context)
 
-                reader1.Close()
+                reader.Close()
                 CachedConfigAPIMethods = Nothing
-                deserial1 = Nothing
-                reader1 = Nothing
+                deserializer = Nothing
+                reader = Nothing
             End If
 
         Catch ex As Exception
             LogError(ex, True)
-            If reader1 IsNot Nothing Then reader1.Close()
+            If reader IsNot Nothing Then reader.Close()
             Return False
         End Try
 
