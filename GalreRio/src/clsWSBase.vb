@@ -57,8 +57,32 @@ Public MustInherit Class clsWSBase
     Protected MustOverride Sub CloseAllConnections()
 
     Public WebSocketPingTimer As System.Timers.Timer = Nothing
-    Protected ReadOnly pingTimerLock As New Object
+    Private ReadOnly pingTimerLock As New Object
+    ''' <summary>
+    ''' True from ArmPingTimer until DisarmPingTimer. A tick still running when the link closes
+    ''' then leaves the timer stopped instead of re-arming it.
+    ''' </summary>
     Protected pingTimerActive As Boolean = False
+
+    Protected Sub ArmPingTimer()
+        SyncLock pingTimerLock
+            pingTimerActive = True
+            WebSocketPingTimer.Start()
+        End SyncLock
+    End Sub
+
+    Protected Sub RestartPingTimerIfArmed()
+        SyncLock pingTimerLock
+            If pingTimerActive Then WebSocketPingTimer.Start()
+        End SyncLock
+    End Sub
+
+    Protected Sub DisarmPingTimer()
+        SyncLock pingTimerLock
+            pingTimerActive = False
+            WebSocketPingTimer.Stop()
+        End SyncLock
+    End Sub
     ''' <summary>
     ''' Ping interval in milliseconds while the link is not usable. The example values ping every
     ''' second while connecting and every five seconds once usable.

@@ -111,10 +111,7 @@ Public Class clsWSClient
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            SyncLock pingTimerLock
-                pingTimerActive = True
-                WebSocketPingTimer.Start()
-            End SyncLock
+            ArmPingTimer()
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -124,9 +121,7 @@ Public Class clsWSClient
         Try
             ' Keeps the timer cycling without sending while pings are suspended.
             If skipPingTimer Then
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
                 Exit Sub
             End If
 
@@ -141,9 +136,7 @@ Public Class clsWSClient
             If Not WasManuallyKilled AndAlso pingTimerActive Then
                 Dim pingjobj = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(activeClient.WebSocketServiceID, pingMessage, "", "", "value", Nothing, GetWSBase())
                 SendWebSocket(pingjobj)
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
             End If
         Catch ex As Exception
             LogError(ex)
@@ -156,10 +149,7 @@ Public Class clsWSClient
             ' On a deliberate router drop the timer keeps running for the direct client that
             ' replaces it.
             If WebSocketPingTimer IsNot Nothing AndAlso Not routerClientWasManuallyKilled Then
-                SyncLock pingTimerLock
-                    pingTimerActive = False
-                    WebSocketPingTimer.Stop()
-                End SyncLock
+                DisarmPingTimer()
             End If
             ' Reconnects only when the loss was not caused on purpose.
             If Not WasManuallyKilled And Not routerClientWasManuallyKilled Then
@@ -347,10 +337,7 @@ Public Class clsWSClient
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            SyncLock pingTimerLock
-                pingTimerActive = True
-                WebSocketPingTimer.Start()
-            End SyncLock
+            ArmPingTimer()
             ConnectionUsable = True
         Catch ex As Exception
             LogError(ex)
@@ -364,10 +351,7 @@ Public Class clsWSClient
             If Not InitInfo.isRemoteConnection Then
                 ConnectionUsable = False
                 If WebSocketPingTimer IsNot Nothing Then
-                    SyncLock pingTimerLock
-                        pingTimerActive = False
-                        WebSocketPingTimer.Stop()
-                    End SyncLock
+                    DisarmPingTimer()
                 End If
                 If Not WasManuallyKilled Then
                     firstPing = True
@@ -383,10 +367,7 @@ Public Class clsWSClient
 
                 ConnectionUsable = False
                 If WebSocketPingTimer IsNot Nothing Then
-                    SyncLock pingTimerLock
-                        pingTimerActive = False
-                        WebSocketPingTimer.Stop()
-                    End SyncLock
+                    DisarmPingTimer()
                 End If
 
                 ' Example: first attempt at 0 s. A close at 5 s retries direct. A close at 12

@@ -67,10 +67,7 @@ Public Class clsWSClientHostRouter
                 WebSocketPingTimer.AutoReset = False
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
-            SyncLock pingTimerLock
-                pingTimerActive = True
-                WebSocketPingTimer.Start()
-            End SyncLock
+            ArmPingTimer()
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -79,9 +76,7 @@ Public Class clsWSClientHostRouter
     Private Sub WebSocketPingTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs)
         Try
             If skipPingTimer Then
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
                 Exit Sub
             End If
 
@@ -96,9 +91,7 @@ Public Class clsWSClientHostRouter
             If Not WasManuallyKilled AndAlso pingTimerActive Then
                 Dim pingjobj = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(MyWSClient.WebSocketServiceID, pingMessage)
                 SendWebSocket(pingjobj)
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
             End If
         Catch ex As Exception
             LogError(ex)
@@ -109,10 +102,7 @@ Public Class clsWSClientHostRouter
     Private Sub MyWSClient_ConnectionClosed(sender As Object, e As EventArgs)
         Try
             If WebSocketPingTimer IsNot Nothing Then
-                SyncLock pingTimerLock
-                    pingTimerActive = False
-                    WebSocketPingTimer.Stop()
-                End SyncLock
+                DisarmPingTimer()
             End If
 
             ' Cleared on every close. Only a later ping answer sets it back.

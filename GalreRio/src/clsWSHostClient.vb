@@ -146,9 +146,7 @@ Public Class clsWSHostClient
             ' While pings are skipped the timer is restarted without sending, so the ping loop
             ' keeps running.
             If skipPingTimer Then
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
                 Exit Sub
             End If
 
@@ -164,9 +162,7 @@ Public Class clsWSHostClient
                 Dim PingMsg As JObject = SiMonWebSocketJObjectHelpers.GenerateJObjectForSiMonWebsocket(activeClient.WebSocketServiceID, pingMessage, "", "", "value", Nothing, Me.GetWSBase, False, False)
                 SendWebSocket(PingMsg)
 
-                SyncLock pingTimerLock
-                    If pingTimerActive Then WebSocketPingTimer.Start()
-                End SyncLock
+                RestartPingTimerIfArmed()
             End If
         Catch ex As Exception
             LogError(ex)
@@ -317,10 +313,7 @@ Public Class clsWSHostClient
                 AddHandler WebSocketPingTimer.Elapsed, AddressOf WebSocketPingTimer_Elapsed
             End If
 
-            SyncLock pingTimerLock
-                pingTimerActive = True
-                WebSocketPingTimer.Start()
-            End SyncLock
+            ArmPingTimer()
 
             ConnectionUsable = True
         Catch ex As Exception
@@ -331,10 +324,7 @@ Public Class clsWSHostClient
     Private Sub MyWSLocalClient_ConnectionClosed(sender As Object, e As EventArgs)
         Try
             If WebSocketPingTimer IsNot Nothing Then
-                SyncLock pingTimerLock
-                    pingTimerActive = False
-                    WebSocketPingTimer.Stop()
-                End SyncLock
+                DisarmPingTimer()
             End If
             ' The link is marked unusable before a new direct attempt is started.
             ConnectionUsable = False
