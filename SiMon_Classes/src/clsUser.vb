@@ -22,7 +22,7 @@ Public Class clsUser
     ''' </summary>
     Public Shared BasicHashLength As Integer = 50
     Public Shared BasicSaltLength As Integer = 100
-    Public Shared BasicIterations As Integer = 10
+    Public Shared BasicIterations As Integer = 600000
 
     Private Sub NotifyPropertyChanged(Optional info As String = Nothing)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(info))
