@@ -79,11 +79,13 @@ public class HostTests : IClassFixture<LoopbackHost>, IDisposable
         Assert.Equal(Enumerable.Range(0, 10).Select(i => LoopbackHost.Start.AddMinutes(i)), result.Dates.Select(d => DateTime.FromOADate(d)));
     }
 
-    [Fact]
-    public async Task Formula_TakesARepeatedVariableOnce()
+    [Theory]
+    [InlineData("[a]*[a]+[b]")]
+    [InlineData("[a]*[a]+[b] //1")] // as the provider names a second template with the same formula
+    public async Task Formula_TakesARepeatedVariableOnce(string text)
     {
-        var template = FormulaProvider.GetInstance(null!).CreateAndValidateTemplate("[a]*[a]+[b]");
-        var formula = new FormulaInstance("[a]*[a]+[b]", template, false, ValueMatchingType.Minute, template.Variables);
+        var template = FormulaProvider.GetInstance(null!).CreateAndValidateTemplate(text);
+        var formula = new FormulaInstance(text, template, false, ValueMatchingType.Minute, template.Variables);
 
         var result = await DataHandler.GetInstance(null).TryAddAndFetch(formula, formula.Name, LoopbackHost.Start, LoopbackHost.Start.AddMinutes(10), _Sender, _Messenger, CancellationToken.None);
 

@@ -131,6 +131,10 @@ public class LocalTests : IDisposable
 
             Assert.Equal(("[a]*2+[b]", "a*2+b", false), (template.Formula, template.BracketlessFormula, template.HasError));
             Assert.Equal(["a", "b"], template.Variables);
+            // Only arithmetic of numbers, the variables and System.Math compiles; other code is an error.
+            Assert.False(provider.CreateAndValidateTemplate("Math.Sqrt([a])*2").HasError);
+            Assert.True(provider.CreateAndValidateTemplate("[a]+System.IO.Directory.GetFiles(\"/\").Length").HasError);
+            Assert.True(provider.CreateAndValidateTemplate("[a]; System.IO.File.Delete(\"x\")").HasError);
         }
         finally
         {

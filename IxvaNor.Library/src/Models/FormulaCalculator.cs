@@ -4,6 +4,7 @@ using IxvaNor.Library.Services;
 using CommunityToolkit.Mvvm.Messaging;
 using GalreRio;
 using Microsoft.CodeAnalysis.CSharp;
+using Microsoft.CodeAnalysis.CSharp.Syntax;
 using System.Reflection;
 using Microsoft.CodeAnalysis;
 using Microsoft.CodeAnalysis.Emit;
@@ -113,6 +114,10 @@ namespace IxvaNor.Library.Models
 
         private static string ParseCodeFromFormula(string formula, List<string> sources)
         {
+            // Only plain arithmetic of numbers, the variables and System.Math goes into the code, without
+            // comments such as a " //1" suffix. Any other text leaves the return empty, so it fails to compile.
+            ExpressionSyntax expression = SyntaxFactory.ParseExpression(formula);
+            formula = IsPlainArithmetic(expression, sources) ? expression.ToString() : "";
             return $@"using System;
                 namespace IxvaNor.Library.Models
                 {{
@@ -125,6 +130,17 @@ namespace IxvaNor.Library.Models
                     }}
                 }}";
         }
+        private static bool IsPlainArithmetic(ExpressionSyntax expression, List<string> sources) =>
+            !expression.ContainsDiagnostics && expression.DescendantNodesAndSelf().All(node => node switch
+            {
+                IdentifierNameSyntax name => sources.Contains(name.Identifier.Text) || name.Parent is MemberAccessExpressionSyntax,
+                MemberAccessExpressionSyntax access => access.Expression is IdentifierNameSyntax { Identifier.Text: "Math" },
+                ArgumentSyntax argument => argument.RefKindKeyword.IsKind(SyntaxKind.None),
+                _ => node is LiteralExpressionSyntax { RawKind: (int)SyntaxKind.NumericLiteralExpression } or ParenthesizedExpressionSyntax
+                    or InvocationExpressionSyntax or ArgumentListSyntax
+                    || node.Kind() is SyntaxKind.AddExpression or SyntaxKind.SubtractExpression or SyntaxKind.MultiplyExpression
+                    or SyntaxKind.DivideExpression or SyntaxKind.ModuloExpression or SyntaxKind.UnaryMinusExpression or SyntaxKind.UnaryPlusExpression
+            });
         private static bool TryCreateExecutionBasis(ref Type? type, ref object? obj, SyntaxTree syntaxTree)
         {
             string assemblyName = Path.GetRandomFileName();
