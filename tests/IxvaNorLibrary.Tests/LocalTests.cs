@@ -146,6 +146,22 @@ public class LocalTests : IDisposable
     }
 
     [Fact]
+    public void MeterAnalysis_AllTimeTablePutsEachMetersValuesUnderTheirOwnDates()
+    {
+        var start = new DateTime(2024, 1, 1);
+        MeterBarWrapper Meter(string name, int firstDay, double[] values) => new(
+            new MeterInstance(new MeterBasis(new clsDataKonfig { sName = name }), 2024, 1, null, Aggregation.Sum, AggregationLevel.Daily, AggregationWeekdays.AllDays),
+            new FetchingResult(values, [.. values.Select((_, i) => start.AddDays(firstDay + i).ToOADate())], true), null!);
+        var analysis = new TestMeterAnalysis { SelectedAggregationLevel = AggregationLevel.Daily };
+
+        analysis.ShowAllTime([Meter("a", 0, [1, 2]), Meter("b", 1, [5, 6])]);
+
+        Assert.Equal(6, analysis.MeterDataTable.Columns.Count);
+        Assert.Equal(["1", "2", DBNull.Value], analysis.MeterDataTable.Rows[0].ItemArray[3..]);
+        Assert.Equal([DBNull.Value, "5", "6"], analysis.MeterDataTable.Rows[1].ItemArray[3..]);
+    }
+
+    [Fact]
     public void MeterAverages_PutTheFirstHourOfTheYearInTheFirstSlot_AndAnEmptyRangePassesTheConstraint()
     {
         var jan1 = new DateTime(2024, 1, 1);

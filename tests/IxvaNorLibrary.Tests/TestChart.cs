@@ -46,3 +46,14 @@ internal sealed class HeadlessPlot : IPlotControl
     public void SetCursor(Cursor cursor) { }
     public float DetectDisplayScale() => 1;
 }
+
+/// <summary>IxvaNor.Library's meter analysis on a headless plot control, without a cache, so it draws only what it is handed.</summary>
+internal sealed class TestMeterAnalysis()
+    : MeterAnalasysControlViewModelBase(new WeakReferenceMessenger(), null!, null!, IxvaNor.Library.Services.LanguageProvider.Instance, null!, null!)
+{
+    public void ShowAllTime(IEnumerable<MeterBarWrapper> meters)
+    {
+        PlotControl = new HeadlessPlot();
+        AddAllTimeBarAndTable(meters);
+    }
+}

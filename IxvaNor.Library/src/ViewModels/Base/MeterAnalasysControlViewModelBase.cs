@@ -321,7 +321,11 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
             if (firstBarColorFallback.HasValue) 
                 meter.Color = ColorProvider.ConvertScottPlotToDrawing(firstBarColorFallback.GetValueOrDefault());
 
-            AddRowToDataTable(dataTable, meter.FetchingResult.Values, meter.MeterInstance.MeterBasis.Name, meter.MeterInstance.MeterBasis.BaseDataKonfig?.Einheit, meter.MeterInstance.SelectionDescription);
+            // The columns start at the earliest date of all meters, so this meter's row starts at the
+            // column of its own first date.
+            DataTable leadingColumns = new();
+            AddColumnsToDataTable(leadingColumns, min, meter.FetchingResult.Dates[0], SelectedAggregationLevel);
+            AddRowToDataTable(dataTable, meter.FetchingResult.Values, meter.MeterInstance.MeterBasis.Name, meter.MeterInstance.MeterBasis.BaseDataKonfig?.Einheit, meter.MeterInstance.SelectionDescription, leadingColumns.Columns.Count - 1);
             count++;
         }
         PlotControl.Plot.Axes.DateTimeTicksBottom();
@@ -989,19 +993,20 @@ public abstract partial class MeterAnalasysControlViewModelBase : BaseViewModel,
     }
 
     /// <summary>
-    /// The first three columns are name, unit and time source, and values start at column 3. Values
-    /// without a matching column are dropped, and the values are rounded to 4 decimals.
+    /// The first three columns are name, unit and time source, and values start at column 3, or at
+    /// firstColumn. Values without a matching column are dropped, and the values are rounded to 4
+    /// decimals.
     /// </summary>
-    protected static void AddRowToDataTable(DataTable dataTable, double[] values, string? name = null, string? unit = null, string? timesource = null)
+    protected static void AddRowToDataTable(DataTable dataTable, double[] values, string? name = null, string? unit = null, string? timesource = null, int firstColumn = 3)
     {
         DataRow row = dataTable.NewRow();
 
         row[0] = name ?? "";
         row[1] = unit ?? "";
         row[2] = timesource ?? "";
-        for (int i = 3; i < values.Length + 3; i++)
+        for (int i = firstColumn; i < values.Length + firstColumn; i++)
         if (row.Table.Columns.Count > i)
-            row[i] = Math.Round(values[i - 3], 4);
+            row[i] = Math.Round(values[i - firstColumn], 4);
 
         dataTable.Rows.Add(row);
     }
