@@ -258,7 +258,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
                 if (_ResizeDirection is ResizeDirection.Left or ResizeDirection.BottomLeft || 
                     _ResizeDirection == ResizeDirection.TopLeft)
                     x_change = TryResizeHorizontally(ResizeDirection.Left, -x_sign);
-                else
+                else if (_ResizeDirection is not (ResizeDirection.Top or ResizeDirection.Bottom))
                     x_change = TryResizeHorizontally(ResizeDirection.Right, x_sign);
             }
             if (y_move)
@@ -267,7 +267,7 @@ namespace IxvaNor.Controls.WPF.Controls.DashboardElements.Base
                 if (_ResizeDirection is ResizeDirection.Top or ResizeDirection.TopRight || 
                     _ResizeDirection == ResizeDirection.TopLeft)
                     y_change = TryResizeVertically(ResizeDirection.Top, -y_sign);
-                else
+                else if (_ResizeDirection is not (ResizeDirection.Left or ResizeDirection.Right))
                     y_change = TryResizeVertically(ResizeDirection.Bottom, y_sign);
             }
             // The anchor moves only on an axis whose step was accepted, so a rejected step at the
