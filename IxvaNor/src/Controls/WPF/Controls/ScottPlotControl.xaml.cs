@@ -98,10 +98,10 @@ public class ScottPlotControl : UserControl
         if (e.Text == "-")
             return;
 
-        if (e.Text == "." && AppSettings.Language != AppLanguage.English)
+        if (e.Text == "." && AppSettings.Language == AppLanguage.English)
             return;
 
-        if (e.Text == "," && AppSettings.Language == AppLanguage.English)
+        if (e.Text == "," && AppSettings.Language != AppLanguage.English)
             return;
 
         // Single digits parse; everything else not matched above is blocked. Pasted text does not
