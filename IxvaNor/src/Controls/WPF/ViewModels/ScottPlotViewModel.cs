@@ -1190,8 +1190,12 @@ namespace IxvaNor.Controls.WPF.ViewModels
                     var content = await File.ReadAllTextAsync(openFileDialog.FileName);
 
                     // A new configuration is created before the diagrams are read, so the loaded
-                    // elements go into that configuration.
+                    // elements go into that configuration. When its name dialog is cancelled, the
+                    // selection stays as it was and the loaded diagrams are discarded.
+                    var previousConfiguration = ConfigurationSelected;
                     await AddConfiguration();
+                    if (ConfigurationSelected == previousConfiguration)
+                        return;
                     await ReadDiagramsFromDiagramData(FileHandler.LoadDiagramDataFromJson(content));
                 }
             }
