@@ -42,7 +42,7 @@ Partial Public MustInherit Class clsCacheBase
         ' Entries added since the last save are lost.
         TrySync(Sub() ConfigBACnetProperty_Collect = coll, threadContext)
 
-        ' Closing happens only on the success path, after the hand-over.
+        ' Closing happens here after the hand-over, and in the Catch on failure.
         myFileReader.Close()
         coll = Nothing
         mySerializer = Nothing
