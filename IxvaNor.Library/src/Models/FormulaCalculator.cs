@@ -136,9 +136,8 @@ namespace IxvaNor.Library.Models
                 IdentifierNameSyntax name => sources.Contains(name.Identifier.Text) || name.Parent is MemberAccessExpressionSyntax,
                 MemberAccessExpressionSyntax access => access.Expression is IdentifierNameSyntax { Identifier.Text: "Math" },
                 ArgumentSyntax argument => argument.RefKindKeyword.IsKind(SyntaxKind.None),
-                _ => node is LiteralExpressionSyntax { RawKind: (int)SyntaxKind.NumericLiteralExpression } or ParenthesizedExpressionSyntax
-                    or InvocationExpressionSyntax or ArgumentListSyntax
-                    || node.Kind() is SyntaxKind.AddExpression or SyntaxKind.SubtractExpression or SyntaxKind.MultiplyExpression
+                _ => node.Kind() is SyntaxKind.NumericLiteralExpression or SyntaxKind.ParenthesizedExpression or SyntaxKind.InvocationExpression
+                    or SyntaxKind.ArgumentList or SyntaxKind.AddExpression or SyntaxKind.SubtractExpression or SyntaxKind.MultiplyExpression
                     or SyntaxKind.DivideExpression or SyntaxKind.ModuloExpression or SyntaxKind.UnaryMinusExpression or SyntaxKind.UnaryPlusExpression
             });
         private static bool TryCreateExecutionBasis(ref Type? type, ref object? obj, SyntaxTree syntaxTree)
